@@ -66,7 +66,7 @@ Public Class frmMusterDashboard
             m_db = m_RalvariaSync.GetDatabase(sMsg)
             m_settings = m_RalvariaSync.GetSettings(sMsg)
 
-            sharedAPI = New XPEAPIAndDatabaseInterface(m_db)
+            sharedAPI = New XPEAPIAndDatabaseInterface(m_db, Nothing)
 
             If m_db Is Nothing Then
                 bRet = False
