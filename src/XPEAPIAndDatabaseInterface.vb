@@ -297,7 +297,7 @@ Public Class XPEAPIAndDatabaseInterface
     ''' <summary>
     ''' Returns Nothing when no row matches or when the query throws. The error text is dropped.
     ''' </summary>
-    Public Function GetRecordFromDB(Of T)(iID As Integer, Optional sTableOverride As String = "") As BaseData
+    Public Function GetRecordFromDB(Of T)(iID As Integer, Optional sTableOverride As String = "") As T
         Dim sErr As String = ""
         Dim t1 = GetType(T)
         Dim ret As BaseData = Nothing
@@ -330,7 +330,7 @@ Public Class XPEAPIAndDatabaseInterface
         Catch ex As Exception
             ret = Nothing
         End Try
-        Return ret
+        Return CType(CObj(ret), T)
 
     End Function
     Public Function GetCachedReader(iID As Integer) As ReaderData

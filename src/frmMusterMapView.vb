@@ -566,7 +566,7 @@ Public Class frmMusterMapView
                         ' Fires once after 1000 ms on a thread-pool thread, which is why
                         ' ResetBlinks marshals itself back to the UI thread before clearing the
                         ' flags.
-                        Dim ResetTimer = New Threading.Timer(AddressOf ResetBlinks, Nothing, 1000, Timeout.Infinite)
+                        Dim ResetTimer = New Threading.Timer(New TimerCallback(AddressOf ResetBlinks), Nothing, 1000, Timeout.Infinite)
                     End If
                 End If
             Catch ex As Exception

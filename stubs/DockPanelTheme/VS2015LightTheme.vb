@@ -154,7 +154,7 @@ Namespace WeifenLuo.WinFormsUI.Docking
             Dim x = 0
             For Each w In widths
                 Dim sw = CInt(Math.Floor(w * scale))
-                rects.Add(New Rectangle(x, If(IsDocument, 0, 0), sw, Height - 2))
+                rects.Add(New Rectangle(x, 0, sw, Height - 2))
                 x += sw
             Next
             Return rects
@@ -323,7 +323,7 @@ Namespace WeifenLuo.WinFormsUI.Docking
             g.Clear(If(active, Accent, Back))
             Dim right = Width - 6 - If(ShowClose, GlyphSize + 6, 0) - If(ShowPin, GlyphSize + 6, 0)
             Using sf = TextFormat(), b As New SolidBrush(fore)
-                g.DrawString(DockPane.CaptionText, Font, b, New Rectangle(6, 0, Math.Max(0, right - 6), Height), sf)
+                g.DrawString(If(DockPane.CaptionText, ""), Font, b, New Rectangle(6, 0, Math.Max(0, right - 6), Height), sf)
             End Using
             If ShowClose Then DrawCross(g, CloseRect, fore)
             If ShowPin Then DrawPin(g, PinRect, fore, DockPane.IsAutoHide)
@@ -411,7 +411,7 @@ Namespace WeifenLuo.WinFormsUI.Docking
                     Dim isActive = kv.Key.Content Is DockPanel.ActiveAutoHideContent
                     Dim fore = If(isActive, Accent, Ink)
                     Dim state = kv.Key.Content.DockHandler.DockState
-                    Dim bar As Rectangle, tr As Rectangle
+                    Dim bar As Rectangle
                     Select Case state
                         Case DockState.DockLeftAutoHide : bar = New Rectangle(r.X, r.Y, lineW, r.Height)
                         Case DockState.DockRightAutoHide : bar = New Rectangle(r.Right - lineW, r.Y, lineW, r.Height)
@@ -430,8 +430,8 @@ Namespace WeifenLuo.WinFormsUI.Docking
                             g.DrawString(kv.Key.Content.DockHandler.TabText, Font, b, New RectangleF(0, 0, r.Height, textW), sf)
                             g.Restore(saved)
                         Else
-                            tr = If(state = DockState.DockTopAutoHide, New Rectangle(r.X, r.Y + lineW, r.Width, r.Height - lineW),
-                                                                      New Rectangle(r.X, r.Y, r.Width, r.Height - lineW))
+                            Dim tr = If(state = DockState.DockTopAutoHide, New Rectangle(r.X, r.Y + lineW, r.Width, r.Height - lineW),
+                                                                          New Rectangle(r.X, r.Y, r.Width, r.Height - lineW))
                             g.DrawString(kv.Key.Content.DockHandler.TabText, Font, b, tr, sf)
                         End If
                     End Using

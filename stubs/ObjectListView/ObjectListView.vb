@@ -16,7 +16,7 @@ Namespace BrightIdeasSoftware
 
         Private ReadOnly m_emptyLabel As New Label()
         Private m_rowHeight As Integer = -1
-        Private m_sorting As SortOrder = SortOrder.None
+        Private m_emptyShown As Boolean = False
 
         ''' <summary>Raised for every cell when UseCellFormatEvents is True.</summary>
         Public Event FormatCell As EventHandler(Of FormatCellEventArgs)
@@ -29,8 +29,6 @@ Namespace BrightIdeasSoftware
             Controls.Add(m_emptyLabel)
         End Sub
 
-#Region "Properties"
-
         Public ReadOnly Property AllColumns As New List(Of OLVColumn)
         ''' <summary>Stored only: rows are not painted in alternating colours.</summary>
         Public Property AlternateRowBackColor As Color = Color.Empty
@@ -39,14 +37,7 @@ Namespace BrightIdeasSoftware
         Public Property UseCellFormatEvents As Boolean = False
 
         ''' <summary>Kept away from ListView.Sorting so rows are never re-sorted on insert.</summary>
-        Public Shadows Property Sorting As SortOrder
-            Get
-                Return m_sorting
-            End Get
-            Set(value As SortOrder)
-                m_sorting = value
-            End Set
-        End Property
+        Public Shadows Property Sorting As SortOrder = SortOrder.None
 
         ''' <summary>Text shown in the list while it has no rows.</summary>
         Public Property EmptyListMsg As String
@@ -100,10 +91,6 @@ Namespace BrightIdeasSoftware
                 Return SelectedItems(0).Tag
             End Get
         End Property
-
-#End Region
-
-#Region "Rows"
 
         Public Sub AddObject(model As Object)
             If model Is Nothing Then Return
@@ -240,10 +227,6 @@ Namespace BrightIdeasSoftware
             End Function
         End Class
 
-#End Region
-
-#Region "Layout"
-
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
 
@@ -275,11 +258,16 @@ Namespace BrightIdeasSoftware
             Dim top As Integer = If(HeaderStyle = ColumnHeaderStyle.None OrElse Columns.Count = 0, 0, Font.Height + 8)
             m_emptyLabel.Bounds = New Rectangle(0, top, ClientSize.Width, Math.Max(0, ClientSize.Height - top))
             m_emptyLabel.BackColor = BackColor
-            m_emptyLabel.Visible = Items.Count = 0 AndAlso Not String.IsNullOrEmpty(EmptyListMsg)
-            If m_emptyLabel.Visible Then m_emptyLabel.BringToFront()
+            Dim show As Boolean = Items.Count = 0 AndAlso Not String.IsNullOrEmpty(EmptyListMsg)
+            m_emptyLabel.Visible = show
+            If show AndAlso Not m_emptyShown Then
+                ' Re-adding the shown label puts it above the list's own item area (under Mono
+                ' BringToFront does not).
+                Controls.Remove(m_emptyLabel)
+                Controls.Add(m_emptyLabel)
+            End If
+            m_emptyShown = show
         End Sub
-
-#End Region
 
     End Class
 

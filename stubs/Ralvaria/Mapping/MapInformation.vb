@@ -119,12 +119,13 @@ Namespace Ralvaria.Mapping
                     g.DrawRectangle(pen, rc.X, rc.Y, rc.Width, rc.Height)
                 End Using
             End If
-            Using sf As New StringFormat() With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center,
-                                                  .Trimming = StringTrimming.EllipsisCharacter},
+            ' Name and count at the top, so boxes drawn inside a bigger box do not hide its count.
+            Using sf As New StringFormat() With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Near,
+                                                  .Trimming = StringTrimming.EllipsisCharacter, .FormatFlags = StringFormatFlags.LineLimit},
                   brText As New SolidBrush(cText)
-                Dim hName = Math.Min(rc.Height / 2, fontName.GetHeight(g) * 2)
-                g.DrawString(zr.Name, fontName, brText, New RectangleF(rc.X, rc.Y, rc.Width, hName), sf)
-                g.DrawString(zr.count.ToString(), fontCount, brText, New RectangleF(rc.X, rc.Y + hName, rc.Width, rc.Height - hName), sf)
+                Dim hName = Math.Min(rc.Height / 2, fontName.GetHeight(g) + 4)
+                g.DrawString(zr.Name, fontName, brText, New RectangleF(rc.X, rc.Y + 2, rc.Width, hName), sf)
+                g.DrawString(zr.count.ToString(), fontCount, brText, New RectangleF(rc.X, rc.Y + 2 + hName, rc.Width, rc.Height - hName - 2), sf)
             End Using
         End Sub
 
