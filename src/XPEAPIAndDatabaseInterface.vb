@@ -367,7 +367,7 @@ Public Class XPEAPIAndDatabaseInterface
                 htReaderLocations(rl.reader_id) = rl
             ElseIf (sList = "users_last_zone") Then
                 ' user_zone
-                Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users on users.id=users_last_zone.id"), UserLastZoneData)
+                Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)"), UserLastZoneData)
                 UpdateUserZone(ulz)
             ElseIf (sList = "map_views") Then
                 Dim ulz = CType(GetRecordFromDB(Of MapViewData)(i), MapViewData)
@@ -399,7 +399,7 @@ Public Class XPEAPIAndDatabaseInterface
                 htReaderLocations(rl.reader_id) = rl
             ElseIf (sList = "users_last_zone") Then
                 ' user_zone
-                Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users on users.id=users_last_zone.id"), UserLastZoneData)
+                Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)"), UserLastZoneData)
                 UpdateUserZone(ulz)
             ElseIf (sList = "map_views") Then
                 Dim bGotit As Boolean = False

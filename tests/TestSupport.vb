@@ -112,3 +112,29 @@ Module TestSupport
         Return New List(Of Integer)(a)
     End Function
 End Module
+
+''' <summary>Answers modal windows (dialogs, message boxes) that the code under test opens.</summary>
+Public Class DialogAnswerer
+    Implements IDisposable
+    Private ReadOnly m_timer As New Windows.Forms.Timer With {.Interval = 100}
+    Public ReadOnly Seen As New List(Of String)
+
+    ''' <summary>answer gets each newly opened window other than the program's own forms.</summary>
+    Public Sub New(answer As Action(Of Form))
+        Dim setSeen As New HashSet(Of Form)
+        AddHandler m_timer.Tick, Sub()
+                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                         If f.Visible AndAlso Not setSeen.Contains(f) AndAlso f.Modal Then
+                                             setSeen.Add(f)
+                                             Seen.Add(f.Text)
+                                             answer(f)
+                                         End If
+                                     Next
+                                 End Sub
+        m_timer.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_timer.Dispose()
+    End Sub
+End Class
