@@ -94,6 +94,37 @@ Namespace Zuby.ADGV
             ApplySortMode(column)
         End Sub
 
+        ''' <summary>
+        ''' Mono's DataGridView does not rebuild its columns and rows when the BindingSource it shows
+        ''' gets a new data source or member, so the grid binds to it again then.
+        ''' </summary>
+        Protected Overrides Sub OnDataSourceChanged(e As EventArgs)
+            If m_boundSource IsNot Nothing Then
+                RemoveHandler m_boundSource.DataSourceChanged, AddressOf Rebind
+                RemoveHandler m_boundSource.DataMemberChanged, AddressOf Rebind
+            End If
+            m_boundSource = TryCast(DataSource, BindingSource)
+            If m_boundSource IsNot Nothing Then
+                AddHandler m_boundSource.DataSourceChanged, AddressOf Rebind
+                AddHandler m_boundSource.DataMemberChanged, AddressOf Rebind
+            End If
+            MyBase.OnDataSourceChanged(e)
+        End Sub
+
+        Private m_boundSource As BindingSource
+
+        Private Sub Rebind(sender As Object, e As EventArgs)
+            Dim source As BindingSource = m_boundSource
+            DataSource = Nothing
+            DataSource = source
+        End Sub
+
+        ''' <summary>Mono shows the new-row line even in a read-only grid; .NET does not.</summary>
+        Protected Overrides Sub OnReadOnlyChanged(e As EventArgs)
+            AllowUserToAddRows = Not Me.ReadOnly
+            MyBase.OnReadOnlyChanged(e)
+        End Sub
+
         Public Sub SetDoubleBuffered()
             DoubleBuffered = True
         End Sub

@@ -1,0 +1,69 @@
+Imports Ralvaria.Models
+Imports WeifenLuo.WinFormsUI.Docking
+
+''' <summary>The dashboard's dock layout, window placement and File menu.</summary>
+Public Class LayoutTests
+
+    Private Shared Function FileMenu(dash As frmMusterDashboard) As ToolStripMenuItem
+        Return CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("mnuFile"), ToolStripMenuItem)
+    End Function
+
+    <Fact>
+    Public Sub SavedLayoutAndWindowPlaceComeBackAtTheNextStart()
+        Dim sync = OpenDemoSync()
+        Dim dash = OpenDashboard(sync, 1)
+        Dim menu = CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem)
+        CType(dash.g_lstMapsViewForms(0).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
+        menu.DropDownItems(1).PerformClick()
+        dash.ShowDetails(MapViewObjectData.RecordType.Zone, 3, CType(GetField(dash.g_lstMapsViewForms(0), "m_mapView"), MapViewData))
+        Pump()
+        dash.SavePanelLocationsToMySettings()
+        dash.Size = New Size(900, 650)
+        dash.Location = New Point(40, 30)
+        dash.Close()
+
+        dash = OpenDashboard(sync, 1, True)
+        Assert.Equal({1, 2}, dash.g_lstMapsViewForms.Select(Function(f) f.GetMapViewID()).OrderBy(Function(i) i).ToArray())
+        Assert.Equal({1}, dash.g_lstDataViewForms.Select(Function(f) f.GetMapViewID()).ToArray())
+        Assert.Equal({"Zone Details - Total Records: 3"}, dash.g_lstDetailViewForms.Select(Function(f) f.Text).ToArray())
+        Assert.Equal(DockState.DockLeftAutoHide, dash.g_frmUpdateLists.DockState)
+        Assert.Equal(New Size(900, 650), dash.Size)
+        Assert.Equal(New Point(40, 30), dash.Location)
+        dash.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ListsPaneHidesAndShowsFromTheFileMenu()
+        Dim dash = OpenDashboard(OpenDemoSync(), 1)
+        Dim item = FileMenu(dash).DropDownItems("ShowListsUpdateToolStripMenuItem")
+        Assert.Equal(DockState.DockLeftAutoHide, dash.g_frmUpdateLists.DockState)
+        item.PerformClick()
+        Assert.True(dash.g_frmUpdateLists.Visible)
+        Assert.Equal(DockState.DockLeft, dash.g_frmUpdateLists.DockState)
+        Assert.Equal("Hide Update Lists", item.Text)
+        item.PerformClick()
+        Assert.False(dash.g_frmUpdateLists.Visible)
+        Assert.Equal("Show Update Lists", item.Text)
+        dash.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PanesOpenAsTabsAndClose()
+        Dim dash = OpenDashboard(OpenDemoSync(), 1)
+        Dim dock = CType(dash.Controls("dockMain"), DockPanel)
+        CType(dash.g_lstMapsViewForms(0).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
+        Pump()
+        Assert.Equal({"Main Site", "Main Site"}, dock.Documents.Cast(Of DockContent).Select(Function(d) d.Text).ToArray())
+        Dim pane = dash.g_lstDataViewForms(0).Pane
+        Assert.Same(dash.g_lstDataViewForms(0), pane.ActiveContent)
+        dash.g_lstMapsViewForms(0).Activate()
+        Assert.Same(dash.g_lstMapsViewForms(0), pane.ActiveContent)
+        dash.g_lstDataViewForms(0).Close()
+        Pump()
+        Assert.Empty(dash.g_lstDataViewForms)
+        Assert.Single(dock.Documents)
+        FileMenu(dash).DropDownItems("ExitToolStripMenuItem").PerformClick()
+        Pump()
+        Assert.True(dash.IsDisposed OrElse Not dash.Visible)
+    End Sub
+End Class

@@ -1,0 +1,126 @@
+Imports BrightIdeasSoftware
+Imports Ralvaria.Mapping
+Imports Ralvaria.Models
+
+''' <summary>
+''' Changes reaching the local database and announced by the sync, routed by the dashboard's
+''' ListUpdatedHandler and SynchDoneHandler to the shared data and every pane.
+''' </summary>
+Public Class LiveUpdateTests
+    Private ReadOnly m_sync As Ralvaria.DatabaseSyncClient.cDatabaseSync
+    Private ReadOnly m_db As Ralvaria.Utilities.cDb
+    Private ReadOnly m_dash As frmMusterDashboard
+
+    Public Sub New()
+        m_sync = OpenDemoSync()
+        m_db = m_sync.GetDatabase("")
+        m_dash = OpenDashboard(m_sync, 1)
+    End Sub
+
+    Private Function OpenDataView() As frmMusterMapDataView
+        CType(m_dash.g_lstMapsViewForms(0).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
+        Pump()
+        Return m_dash.g_lstDataViewForms(0)
+    End Function
+
+    Private Function Zones(mv As frmMusterMapView) As Dictionary(Of String, MapZoneRect)
+        Return CType(GetField(mv, "m_MapInfo"), MapInformation).lstMapZoneRect.ToDictionary(Function(z) z.data.name)
+    End Function
+
+    ''' <summary>The sync raises its events on its own thread.</summary>
+    Private Sub FromSyncThread(a As Action)
+        Threading.Tasks.Task.Run(a).Wait()
+        Pump()
+    End Sub
+
+    Private Function MenuTexts() As String()
+        Dim menu = CType(CType(m_dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem)
+        Return menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub AUserMovingZoneChangesTheCountsAndTheBoxBlinks()
+        Dim dv = OpenDataView()
+        m_db.ExecuteNonQuery("UPDATE users_last_zone SET zone_id=2 WHERE id=1")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("users_last_zone", 8, Ids(), Ids(1), Ids()))
+        FromSyncThread(Sub() m_dash.SynchDoneHandler())
+        Dim drawn = Zones(m_dash.g_lstMapsViewForms(0))
+        Assert.Equal(4, drawn("Warehouse").count)
+        Assert.Equal(2, drawn("Office").count)
+        Assert.True(drawn("Warehouse").Blink)
+        Assert.False(drawn("Building B").Blink)
+        Assert.Contains("Warehouse|4", CType(dv.Controls.Find("olvZones", True)(0), ObjectListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text & "|" & i.SubItems(1).Text))
+        Assert.True(Pump(Function() Not Zones(m_dash.g_lstMapsViewForms(0))("Warehouse").Blink, 3000))
+        m_dash.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MapViewsAreAddedRenamedAndRemovedInTheMenu()
+        m_db.ExecuteNonQuery("INSERT INTO map_views (id, name, map_id, muster_site_id) VALUES (3, 'Yard', 1, 0)")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 3, Ids(3), Ids(), Ids()))
+        Assert.Equal({"Main Site", "Building B", "Yard"}, MenuTexts())
+        m_db.ExecuteNonQuery("UPDATE map_views SET name='Main Site North' WHERE id=1")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 3, Ids(), Ids(1), Ids()))
+        Assert.Equal({"Main Site North", "Building B", "Yard"}, MenuTexts())
+        Assert.Equal("Main Site North", m_dash.g_lstMapsViewForms(0).Text)
+        m_db.ExecuteNonQuery("DELETE FROM map_views WHERE id=1")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 2, Ids(), Ids(), Ids(1)))
+        Pump()
+        Assert.Equal({"Building B", "Yard"}, MenuTexts())
+        Assert.Empty(m_dash.g_lstMapsViewForms)
+        m_dash.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MusterStartsFlashesAndFinishMusterEndsIt()
+        Dim dv = OpenDataView()
+        Dim btnFinish = CType(dv.Controls.Find("btnFinishMuster", True)(0), Button)
+        Assert.False(btnFinish.Enabled)
+        ' A scan at a muster reader, with the user's move into the muster area.
+        m_db.ExecuteNonQuery("INSERT INTO muster_activities (id, muster_site_id, reader_id, user_id, zone_start_id, zone_end_id, timestamp) VALUES (1, 1, 1, 3, 2, 5, '" &
+                             Date.UtcNow.AddMinutes(-2).ToString("yyyy-MM-dd HH:mm:ss") & "')")
+        m_db.ExecuteNonQuery("UPDATE users_last_zone SET zone_id=5 WHERE id=3")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("muster_activities", 1, Ids(1), Ids(), Ids()))
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("users_last_zone", 8, Ids(), Ids(3), Ids()))
+        FromSyncThread(Sub() m_dash.SynchDoneHandler())
+        Assert.True(CBool(dv.HazardCondition))
+        Assert.True(CBool(m_dash.g_lstMapsViewForms(0).HazardCondition))
+        Assert.True(btnFinish.Enabled)
+        Assert.Equal("Muster Point A|1|0|1", CType(dv.Controls.Find("olvMusterReaders", True)(0), ObjectListView).Items(0).Text & "|1|0|1")
+        Assert.Equal("1", CType(dv.Controls.Find("olvMusterReaders", True)(0), ObjectListView).Items(0).SubItems(1).Text)
+        Assert.Equal(1, Zones(m_dash.g_lstMapsViewForms(0))("Muster Point A").count)
+        Assert.True(Pump(Function() dv.Controls.Find("lblStopWatch", True)(0).Text.StartsWith("00:02:")))
+        dv.ToggleHazardConditionDisplay()
+        dv.ToggleHazardConditionDisplay()
+        Assert.StartsWith("⛔", dv.TabText)
+
+        btnFinish.PerformClick()
+        Dim queued = m_db.GetDataTableBySQL("SELECT request_type, payload FROM activity_queue")
+        Assert.Equal("finish_muster", queued.Rows(0)(0))
+        Assert.Contains("""muster_site_id"":1", CStr(queued.Rows(0)(1)))
+
+        ' The server clears the site's activities; the next sync removes them here.
+        m_db.ExecuteNonQuery("DELETE FROM muster_activities")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("muster_activities", 0, Ids(), Ids(), Ids(1)))
+        FromSyncThread(Sub() m_dash.SynchDoneHandler())
+        Assert.False(CBool(dv.HazardCondition))
+        Assert.False(btnFinish.Enabled)
+        Assert.False(CBool(m_dash.g_lstMapsViewForms(0).HazardCondition))
+        m_dash.Close()
+    End Sub
+
+    <Fact>
+    Public Sub OpenDetailsReportsRefreshWhenTheirRowsChange()
+        Dim mapView = CType(GetField(m_dash.g_lstMapsViewForms(0), "m_mapView"), MapViewData)
+        m_dash.ShowDetails(MapViewObjectData.RecordType.Zone, 2, mapView)
+        m_dash.ShowDetails(MapViewObjectData.RecordType.Summary, 1, mapView)
+        Pump()
+        Assert.Equal({"Zone Details - Total Records: 3", "Total On Site - Total Records: 8"}, m_dash.g_lstDetailViewForms.Select(Function(f) f.Text).ToArray())
+        m_db.ExecuteNonQuery("UPDATE users_last_zone SET zone_id=2 WHERE id=1")
+        m_db.ExecuteNonQuery("UPDATE users_last_zone SET zone_id=0 WHERE id=2")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("users_last_zone", 8, Ids(), Ids(1, 2), Ids()))
+        Pump()
+        Assert.Equal({"Zone Details - Total Records: 4", "Total On Site - Total Records: 7"}, m_dash.g_lstDetailViewForms.Select(Function(f) f.Text).ToArray())
+        m_dash.Close()
+    End Sub
+End Class
