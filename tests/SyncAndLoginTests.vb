@@ -26,6 +26,13 @@ Public Class SyncAndLoginTests
         Assert.True(sync.SaveSettings(""))
     End Sub
 
+    ''' <summary>What the sync wrote to its lists pane.</summary>
+    Private Shared Function ListsLog(sync As cDatabaseSync) As String
+        Dim frm = sync.GetListsForm()
+        If frm.Handle = IntPtr.Zero Then Return ""
+        Return frm.Controls("txtLog").Text
+    End Function
+
     <Fact>
     Public Sub OpeningAnOlderDatabaseRunsTheProgramsMigrations()
         Dim db = OpenDemoSync(False).GetDatabase("")
@@ -128,7 +135,7 @@ Public Class SyncAndLoginTests
             PointAt(sync, "127.0.0.1:" & iPort, "demo-credential")
             Dim db = sync.GetDatabase("")
             Assert.True(Pump(Function() CInt(db.ExecuteScalarQuery("SELECT COUNT(*) FROM users")) = 8))
-            Assert.True(Pump(Function() sync.GetListsForm().LogText.Contains("map_view_objects")))
+            Assert.True(Pump(Function() ListsLog(sync).Contains("map_view_objects")))
 
             Dim dash = OpenDashboard(sync, 1)
             Using conn As New SqliteConnection("Data Source=" & sServerDb & ";Version=3"), cmd = conn.CreateCommand()
@@ -151,7 +158,7 @@ Public Class SyncAndLoginTests
         Try
             Dim sync = OpenDemoSync(False)
             PointAt(sync, "http://127.0.0.1:" & iPort, "not-the-credential")
-            Assert.True(Pump(Function() sync.GetListsForm().LogText.Contains("refused")))
+            Assert.True(Pump(Function() ListsLog(sync).Contains("refused")))
             Assert.Equal(0, CInt(sync.GetDatabase("").ExecuteScalarQuery("SELECT COUNT(*) FROM users")))
         Finally
             server.Kill()

@@ -37,7 +37,6 @@ Namespace Ralvaria.DatabaseSyncClient
         Private ReadOnly m_evtWake As New AutoResetEvent(False)
         Private m_bOpen As Boolean = False
         Private m_thread As Thread = Nothing
-        Private m_bStop As Boolean = False
         Private m_iState As Integer = -1          ' -1 not announced yet, 0 disconnected, 1 connected
         Private m_iGeneration As Integer = 0      ' bumped by Initialize and OpenSettings
         Private m_setReported As New HashSet(Of String)
@@ -157,13 +156,6 @@ Namespace Ralvaria.DatabaseSyncClient
             m_evtWake.Set()
         End Sub
 
-        ''' <summary>Ends the sync thread (within a pass). The program never calls this; tests may.</summary>
-        Public Sub StopSync()
-            m_bStop = True
-            m_evtWake.Set()
-            If m_thread IsNot Nothing AndAlso m_thread IsNot Thread.CurrentThread Then m_thread.Join(10000)
-        End Sub
-
         ''' <summary>The one log window of this client.</summary>
         Public Function GetListsForm() As frmUpdateLists
             SyncLock m_lock
@@ -227,7 +219,7 @@ Namespace Ralvaria.DatabaseSyncClient
         End Sub
 
         Private Sub ThreadMain()
-            Do While Not m_bStop
+            Do
                 Dim setReported As New HashSet(Of String)
                 Try
                     RunPass(setReported)
@@ -274,7 +266,6 @@ Namespace Ralvaria.DatabaseSyncClient
             Try
                 PostQueue(sBase, setReported)
                 For Each t In m_syncDB.EnabledTables().Where(Function(x) x.IsServerTable)
-                    If m_bStop Then Return
                     Try
                         PullTable(sBase, t)
                     Catch ex As Exception When Not IsFatal(ex)

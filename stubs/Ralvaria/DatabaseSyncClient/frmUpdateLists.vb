@@ -20,16 +20,6 @@ Namespace Ralvaria.DatabaseSyncClient
             Controls.Add(txtLog)
         End Sub
 
-        ''' <summary>The text shown so far (for checks).</summary>
-        Public ReadOnly Property LogText As String
-            Get
-                SyncLock m_lstPending
-                    If Not IsHandleCreated Then Return String.Join(vbCrLf, m_lstPending)
-                End SyncLock
-                Return txtLog.Text
-            End Get
-        End Property
-
         ''' <summary>Appends "&lt;time&gt; &lt;message&gt;". Safe from any thread; kept until the window has a handle.</summary>
         Public Sub WriteMessage(sMsg As String, eLevel As LOG_LEVEL)
             Dim sPrefix = If(eLevel = LOG_LEVEL.ERROR_MSG, "ERROR: ", If(eLevel = LOG_LEVEL.WARNING_MSG, "WARNING: ", ""))
