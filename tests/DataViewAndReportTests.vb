@@ -2,6 +2,7 @@ Imports BrightIdeasSoftware
 Imports Ralvaria.Models
 
 ''' <summary>frmMusterMapDataView and frmDetailsReport as the dashboard opens them, on the demo data.</summary>
+<Collection("Program database")>
 Public Class DataViewAndReportTests
     Private ReadOnly m_sync As Ralvaria.DatabaseSyncClient.cDatabaseSync
 

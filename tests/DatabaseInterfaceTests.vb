@@ -5,6 +5,7 @@ Imports Ralvaria.Models
 ''' Demo zones: Plant (1) with children Warehouse (2: users 3, 4, 5) and Office (3: users 1, 6, 7);
 ''' Building B Lobby (4: user 8); Parking Lot (6: user 2).
 ''' </summary>
+<Collection("Program database")>
 Public Class DatabaseInterfaceTests
     Private ReadOnly m_db As Ralvaria.Utilities.cDb
     Private ReadOnly m_api As XPEAPIAndDatabaseInterface

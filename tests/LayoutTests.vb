@@ -2,6 +2,7 @@ Imports Ralvaria.Models
 Imports WeifenLuo.WinFormsUI.Docking
 
 ''' <summary>The dashboard's dock layout, window placement and File menu.</summary>
+<Collection("Program database")>
 Public Class LayoutTests
 
     Private Shared Function FileMenu(dash As frmMusterDashboard) As ToolStripMenuItem

@@ -6,6 +6,7 @@ Imports Ralvaria.Models
 ''' Changes reaching the local database and announced by the sync, routed by the dashboard's
 ''' ListUpdatedHandler and SynchDoneHandler to the shared data and every pane.
 ''' </summary>
+<Collection("Program database")>
 Public Class LiveUpdateTests
     Private ReadOnly m_sync As Ralvaria.DatabaseSyncClient.cDatabaseSync
     Private ReadOnly m_db As Ralvaria.Utilities.cDb

@@ -2,6 +2,7 @@ Imports Ralvaria.Mapping
 Imports Ralvaria.Models
 
 ''' <summary>frmMusterMapView inside the dashboard, on the demo data.</summary>
+<Collection("Program database")>
 Public Class MapViewTests
     Private ReadOnly m_sync As Ralvaria.DatabaseSyncClient.cDatabaseSync
     Private ReadOnly m_dash As frmMusterDashboard

@@ -8,6 +8,7 @@ Imports Ralvaria.DatabaseSyncClient
 ''' The local database's migration run, sign-in through the server's login_check, the dashboard's
 ''' reading of the signed-in user, and the sync against the server stand-in.
 ''' </summary>
+<Collection("Program database")>
 Public Class SyncAndLoginTests
 
     Private Shared Function FreePort() As Integer

@@ -138,3 +138,28 @@ Public Class DialogAnswerer
         m_timer.Dispose()
     End Sub
 End Class
+
+''' <summary>
+''' The tests use the program's own data folder (My.Application.Info names the program there): a
+''' database found there is moved aside before the tests and put back after them.
+''' </summary>
+Public Class ProgramDatabaseKeeper
+    Implements IDisposable
+    Private ReadOnly m_sFile As String = New cMusterDashboardDatabase().DatabaseFile
+    Private ReadOnly m_sKept As String = m_sFile & ".kept-during-tests"
+
+    Public Sub New()
+        If File.Exists(m_sFile) AndAlso Not File.Exists(m_sKept) Then File.Move(m_sFile, m_sKept)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not File.Exists(m_sKept) Then Return
+        File.Delete(m_sFile)
+        File.Move(m_sKept, m_sFile)
+    End Sub
+End Class
+
+<CollectionDefinition("Program database")>
+Public Class ProgramDatabaseCollection
+    Implements ICollectionFixture(Of ProgramDatabaseKeeper)
+End Class

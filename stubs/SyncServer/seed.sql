@@ -13,13 +13,13 @@ CREATE TABLE client_settings (id INTEGER PRIMARY KEY, enabled_muster_dashboards 
 CREATE TABLE roles (id INTEGER PRIMARY KEY, name TEXT);
 CREATE TABLE readers (id INTEGER PRIMARY KEY, name TEXT);
 CREATE TABLE reader_profiles (id INTEGER PRIMARY KEY, name TEXT);
-CREATE TABLE reader_locations (id INTEGER PRIMARY KEY, reader_id INTEGER, latitude REAL, longitude REAL);
+CREATE TABLE reader_locations (id INTEGER PRIMARY KEY, reader_id INTEGER, latitude DOUBLE, longitude DOUBLE);
 CREATE TABLE zones (id INTEGER PRIMARY KEY, name TEXT, parent_zone_id INTEGER);
 CREATE TABLE users_last_zone (id INTEGER PRIMARY KEY, user_id INTEGER, zone_id INTEGER, current_zone_timestamp TEXT, last_seen_reader_id INTEGER);
 CREATE TABLE maps (id INTEGER PRIMARY KEY, name TEXT, ba_image BLOB, reference_points TEXT);
 CREATE TABLE map_views (id INTEGER PRIMARY KEY, name TEXT, map_id INTEGER, muster_site_id INTEGER);
 CREATE TABLE map_view_objects (id INTEGER PRIMARY KEY, map_view_id INTEGER, record_type INTEGER, record_id INTEGER, name TEXT,
-    map_loc_x REAL, map_loc_y REAL, width INTEGER, height INTEGER, z_order INTEGER, fore_color INTEGER, back_color INTEGER,
+    map_loc_x DOUBLE, map_loc_y DOUBLE, width INTEGER, height INTEGER, z_order INTEGER, fore_color INTEGER, back_color INTEGER,
     fixed_location INTEGER, child_map_view_id INTEGER, exclude_from_details INTEGER);
 CREATE TABLE map_view_summaries (id INTEGER PRIMARY KEY, map_view_id INTEGER, name TEXT, query_sql TEXT, display_order INTEGER, is_hazard_condition INTEGER);
 CREATE TABLE muster_sites (id INTEGER PRIMARY KEY, name TEXT);

@@ -209,13 +209,19 @@ Namespace Ralvaria.DatabaseSyncClient
             m_frmLists.WriteMessage(sMsg, eLevel)
         End Sub
 
-        ''' <summary>Raises an event; a failing handler is logged and does not stop the thread.</summary>
-        Private Sub Raise(a As Action)
-            Try
-                a()
-            Catch ex As Exception
-                Log("An event handler failed: " & ex.Message, LOG_LEVEL.ERROR_MSG)
-            End Try
+        ''' <summary>
+        ''' Calls each handler of an event on its own: a failing handler (e.g. of a window that was
+        ''' closed) is logged and stops neither the others nor the thread.
+        ''' </summary>
+        Private Sub Raise(evt As [Delegate], ParamArray args As Object())
+            If evt Is Nothing Then Return
+            For Each d In evt.GetInvocationList()
+                Try
+                    d.DynamicInvoke(args)
+                Catch ex As Exception
+                    Log("An event handler failed: " & If(ex.InnerException, ex).Message, LOG_LEVEL.ERROR_MSG)
+                End Try
+            Next
         End Sub
 
         Private Sub ThreadMain()
@@ -248,9 +254,9 @@ Namespace Ralvaria.DatabaseSyncClient
             If Not bRaise Then Return
             If bConnected Then
                 Log("Connected to " & sDetail, LOG_LEVEL.INFO_MSG)
-                Raise(Sub() RaiseEvent WebsocketConnected())
+                Raise(WebsocketConnectedEvent)
             Else
-                Raise(Sub() RaiseEvent WebsocketDisconnected())
+                Raise(WebsocketDisconnectedEvent)
             End If
         End Sub
 
@@ -278,7 +284,7 @@ Namespace Ralvaria.DatabaseSyncClient
                 Return
             End Try
             SetConnected(True, iGeneration, sBase)
-            Raise(Sub() RaiseEvent SyncDone())
+            Raise(SyncDoneEvent)
         End Sub
 
         ''' <summary>Unreachable server or refused credential: the pass stops.</summary>
@@ -350,7 +356,7 @@ Namespace Ralvaria.DatabaseSyncClient
                                    New List(Of DbParameter) From {db.NewDbParameter("@id", DbType.Int64, dr("id"))})
             Next
             Dim iLeft = NullToInteger(db.ExecuteScalarQuery("SELECT COUNT(*) FROM activity_queue"))
-            Raise(Sub() RaiseEvent QueueThreadUpdated(iLeft))
+            Raise(QueueThreadUpdatedEvent, iLeft)
         End Sub
 
         Private Sub PullTable(sBase As String, t As cSyncTable)
@@ -365,7 +371,7 @@ Namespace Ralvaria.DatabaseSyncClient
             MergeRows(t.TableName, rows, sVersion, lstIns, lstUpd, lstRem)
             If lstIns.Count + lstUpd.Count + lstRem.Count = 0 Then Return
             Log(t.TableName & ": " & rows.Count & " rows (" & lstIns.Count & " new, " & lstUpd.Count & " changed, " & lstRem.Count & " removed)", LOG_LEVEL.INFO_MSG)
-            Raise(Sub() RaiseEvent ListUpdated(t.TableName, rows.Count, lstIns, lstUpd, lstRem))
+            Raise(ListUpdatedEvent, t.TableName, rows.Count, lstIns, lstUpd, lstRem)
         End Sub
 
         ''' <summary>Diffs the server rows by id against the local table (its own columns only) and stores the version, in one transaction.</summary>

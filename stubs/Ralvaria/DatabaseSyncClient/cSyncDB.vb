@@ -37,13 +37,13 @@ Namespace Ralvaria.DatabaseSyncClient
         Public ReadOnly Roles As New cSyncTable("roles", ID & "name TEXT")
         Public ReadOnly Readers As New cSyncTable("readers", ID & "name TEXT")
         Public ReadOnly ReaderProfiles As New cSyncTable("reader_profiles", ID & "name TEXT")
-        Public ReadOnly ReaderLocations As New cSyncTable("reader_locations", ID & "reader_id INTEGER, latitude REAL, longitude REAL")
+        Public ReadOnly ReaderLocations As New cSyncTable("reader_locations", ID & "reader_id INTEGER, latitude DOUBLE, longitude DOUBLE")
         Public ReadOnly Zones As New cSyncTable("zones", ID & "name TEXT, parent_zone_id INTEGER")
         Public ReadOnly UsersLastZone As New cSyncTable("users_last_zone", ID & "user_id INTEGER, zone_id INTEGER, current_zone_timestamp TEXT, last_seen_reader_id INTEGER")
         Public ReadOnly Maps As New cSyncTable("maps", ID & "name TEXT, ba_image BLOB, reference_points TEXT")
         Public ReadOnly MapViews As New cSyncTable("map_views", ID & "name TEXT, map_id INTEGER, muster_site_id INTEGER")
         Public ReadOnly MapViewObjects As New cSyncTable("map_view_objects", ID & "map_view_id INTEGER, record_type INTEGER, record_id INTEGER, name TEXT, " &
-            "map_loc_x REAL, map_loc_y REAL, width INTEGER, height INTEGER, z_order INTEGER, fore_color INTEGER, back_color INTEGER, " &
+            "map_loc_x DOUBLE, map_loc_y DOUBLE, width INTEGER, height INTEGER, z_order INTEGER, fore_color INTEGER, back_color INTEGER, " &
             "fixed_location INTEGER, child_map_view_id INTEGER, exclude_from_details INTEGER")
         Public ReadOnly MapViewSummariesTable As New cSyncTable("map_view_summaries", ID & "map_view_id INTEGER, name TEXT, query_sql TEXT, display_order INTEGER, is_hazard_condition INTEGER")
         Public ReadOnly MusterSites As New cSyncTable("muster_sites", ID & "name TEXT")
