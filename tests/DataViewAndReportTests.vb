@@ -52,12 +52,22 @@ Public Class DataViewAndReportTests
     End Sub
 
     <Fact>
+    Public Sub AFailingHazardSummaryReadsMinusOneAndIsNotRed()
+        m_sync.GetDatabase("").ExecuteNonQuery("UPDATE map_view_summaries SET query_sql='SELECT user_id FROM no_such_table' WHERE id=3")
+        Dim dash = OpenDashboard(m_sync, 1)
+        Dim summaries = Olv(OpenDataView(dash), "olvSummaries")
+        Assert.Equal("Not Mustered|-1", Rows(summaries)(2))
+        Assert.NotEqual(Color.Red, summaries.Items(2).SubItems(1).BackColor)
+        dash.Close()
+    End Sub
+
+    <Fact>
     Public Sub EmptyListsCollapseAndViewsWithoutMusterSiteHideFinishMuster()
         Dim dash = OpenDashboard(m_sync, 1)
-        Dim api = CType(GetField(dash, "sharedAPI"), XPEAPIAndDatabaseInterface)
-        Dim dv As New frmMusterMapDataView(api, api.lstMapViewData(1))
-        dv.Show(CType(dash.Controls("dockMain"), WeifenLuo.WinFormsUI.Docking.DockPanel))
+        CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem).DropDownItems(1).PerformClick()
+        CType(dash.g_lstMapsViewForms(1).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
         Pump()
+        Dim dv = dash.g_lstDataViewForms.Single(Function(f) f.GetMapViewID() = 2)
         Dim split = CType(dv.Controls.Find("splitContainterZonesMusterReaders", True)(0), SplitContainer)
         Assert.True(split.Panel1Collapsed)
         Assert.False(split.Panel2Collapsed)
@@ -130,7 +140,7 @@ Public Class DataViewAndReportTests
         Dim dash = OpenDashboard(m_sync, 1)
         Dim lstMessages As New List(Of String)
         Using New DialogAnswerer(Sub(f)
-                                     lstMessages.Add(String.Join(" ", f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(fi) fi.FieldType Is GetType(String)).Select(Function(fi) fi.GetValue(f))))
+                                     lstMessages.Add(MessageText(f))
                                      f.Close()
                                  End Sub)
             dash.ShowDetails(MapViewObjectData.RecordType.Summary, 1, CType(GetField(dash.g_lstMapsViewForms(0), "m_mapView"), MapViewData))

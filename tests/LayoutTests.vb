@@ -34,6 +34,22 @@ Public Class LayoutTests
     End Sub
 
     <Fact>
+    Public Sub ARestoredLayoutKeepsOnlyTheUsersPermittedMapViews()
+        Dim sync = OpenDemoSync()
+        Dim dash = OpenDashboard(sync, 1)
+        CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem).DropDownItems(1).PerformClick()
+        CType(dash.g_lstMapsViewForms(1).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
+        Pump()
+        dash.SavePanelLocationsToMySettings()
+        dash.Close()
+
+        dash = OpenDashboard(sync, 2, True)
+        Assert.Equal({1}, dash.g_lstMapsViewForms.Select(Function(f) f.GetMapViewID()).ToArray())
+        Assert.Empty(dash.g_lstDataViewForms)
+        dash.Close()
+    End Sub
+
+    <Fact>
     Public Sub ListsPaneHidesAndShowsFromTheFileMenu()
         Dim dash = OpenDashboard(OpenDemoSync(), 1)
         Dim item = FileMenu(dash).DropDownItems("ShowListsUpdateToolStripMenuItem")

@@ -106,6 +106,31 @@ Public Class SyncAndLoginTests
     End Sub
 
     <Fact>
+    Public Sub SyncSetupLeftWithoutCredentialClosesTheProgramWithItsMessage()
+        OpenDemoSync()
+        UseWinFormsContext()
+        Dim frm As New frmLogin
+        frm.Show()
+        Pump()
+        Dim lstSeen As New List(Of String)
+        Using New DialogAnswerer(Sub(f)
+                                     lstSeen.Add(If(f.Text = "Sync Setup", f.Text, MessageText(f)))
+                                     If f.Text = "Sync Setup" Then
+                                         f.Controls("txtServerAddress").Text = "http://127.0.0.1:1"
+                                         f.Controls("txtReaderID").Text = "1"
+                                         CType(f.Controls("btnOK"), Button).PerformClick()
+                                     Else
+                                         f.Close()
+                                     End If
+                                 End Sub)
+            CType(frm.Controls("btnSettings"), Button).PerformClick()
+        End Using
+        Assert.Equal("Sync Setup", lstSeen(0))
+        Assert.Contains("Maps Client is not connected to a server.  Exiting Application", lstSeen(1))
+        Assert.True(frm.IsDisposed OrElse Not frm.Visible)
+    End Sub
+
+    <Fact>
     Public Sub DashboardReadsTheSignedInUsersPermittedMapViews()
         Dim sync = OpenDemoSync()
         Dim dash = OpenDashboard(sync, 2)

@@ -108,6 +108,11 @@ Module TestSupport
         Return o.GetType().GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(o, args)
     End Function
 
+    ''' <summary>The texts a message box holds (Mono draws its message rather than putting it in a control).</summary>
+    Public Function MessageText(f As Form) As String
+        Return String.Join(" ", f.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Where(Function(fi) fi.FieldType Is GetType(String)).Select(Function(fi) fi.GetValue(f)))
+    End Function
+
     Public Function Ids(ParamArray a As Integer()) As List(Of Integer)
         Return New List(Of Integer)(a)
     End Function
