@@ -58,6 +58,10 @@ Public Class MapViewTests
         Dim pnl = mv.Controls.Find("pnlMap", True)(0)
         Assert.True(pb.Image.Width <= pnl.ClientSize.Width AndAlso pb.Image.Height <= pnl.ClientSize.Height)
         Assert.True(pb.Image.Width >= pnl.ClientSize.Width - 10 OrElse pb.Image.Height >= pnl.ClientSize.Height - 10)
+        Dim iFit = track.Value
+        m_dash.Size = New Size(m_dash.Width - 300, m_dash.Height - 200)
+        Pump()
+        Assert.True(track.Value < iFit)
         m_dash.Close()
     End Sub
 
