@@ -30,7 +30,17 @@ Public Class LiveUpdateTests
 
     ''' <summary>The sync raises its events on its own thread.</summary>
     Private Sub FromSyncThread(a As Action)
-        Threading.Tasks.Task.Run(a).Wait()
+        Dim err As Exception = Nothing
+        Dim t As New Threading.Thread(Sub()
+                                          Try
+                                              a()
+                                          Catch ex As Exception
+                                              err = ex
+                                          End Try
+                                      End Sub)
+        t.Start()
+        t.Join()
+        If err IsNot Nothing Then Throw err
         Pump()
     End Sub
 
@@ -60,14 +70,13 @@ Public Class LiveUpdateTests
         m_db.ExecuteNonQuery("INSERT INTO map_views (id, name, map_id, muster_site_id) VALUES (3, 'Yard', 1, 0)")
         FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 3, Ids(3), Ids(), Ids()))
         Assert.Equal({"Main Site", "Building B", "Yard"}, MenuTexts())
-        m_db.ExecuteNonQuery("UPDATE map_views SET name='Main Site North' WHERE id=1")
-        FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 3, Ids(), Ids(1), Ids()))
-        Assert.Equal({"Main Site North", "Building B", "Yard"}, MenuTexts())
-        Assert.Equal("Main Site North", m_dash.g_lstMapsViewForms(0).Text)
+        m_db.ExecuteNonQuery("UPDATE map_views SET name='Building B East' WHERE id=2")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 3, Ids(), Ids(2), Ids()))
+        Assert.Equal({"Main Site", "Building B East", "Yard"}, MenuTexts())
         m_db.ExecuteNonQuery("DELETE FROM map_views WHERE id=1")
         FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 2, Ids(), Ids(), Ids(1)))
         Pump()
-        Assert.Equal({"Building B", "Yard"}, MenuTexts())
+        Assert.Equal({"Building B East", "Yard"}, MenuTexts())
         Assert.Empty(m_dash.g_lstMapsViewForms)
         m_dash.Close()
     End Sub

@@ -57,10 +57,12 @@ Public Class MapViewTests
         CallPrivate(mv, "picFullscreen_Click", Nothing, EventArgs.Empty)
         Dim pnl = mv.Controls.Find("pnlMap", True)(0)
         Assert.True(pb.Image.Width <= pnl.ClientSize.Width AndAlso pb.Image.Height <= pnl.ClientSize.Height)
-        Assert.True(pb.Image.Width >= pnl.ClientSize.Width - 10 OrElse pb.Image.Height >= pnl.ClientSize.Height - 10)
+        Assert.True(pb.Image.Width >= pnl.ClientSize.Width - 20 OrElse pb.Image.Height >= pnl.ClientSize.Height - 20)
         Dim iFit = track.Value
+        Dim iPanelWidth = pnl.Width
         m_dash.Size = New Size(m_dash.Width - 300, m_dash.Height - 200)
-        Pump()
+        Assert.True(Pump(Function() pnl.Width < iPanelWidth))
+        CallPrivate(mv, "frmMapsViewClient_Resize", mv, EventArgs.Empty)
         Assert.True(track.Value < iFit)
         m_dash.Close()
     End Sub

@@ -145,7 +145,7 @@ Public Class SyncAndLoginTests
     End Sub
 
     Private Shared Function StartServer(iPort As Integer, sDbFile As String) As Process
-        Dim sExe = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "SyncServer", "bin", "Debug", "net48", "SyncServer.exe"))
+        Dim sExe = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(DialogAnswerer).Assembly.Location), "..", "..", "..", "..", "stubs", "SyncServer", "bin", "Debug", "net48", "SyncServer.exe"))
         Dim p = Process.Start(New ProcessStartInfo("mono", """" & sExe & """ --port " & iPort & " --db """ & sDbFile & """") With {.UseShellExecute = False})
         Thread.Sleep(1500)
         Return p

@@ -28,7 +28,7 @@ Module TestSupport
         Dim sSeedDb = Path.Combine(Path.GetTempPath(), "muster-seed-" & Guid.NewGuid().ToString("N") & ".db")
         Using conn As New SqliteConnection("Data Source=" & sSeedDb & ";Version=3"), cmd = conn.CreateCommand()
             conn.Open()
-            cmd.CommandText = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "seed.sql"))
+            cmd.CommandText = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(DialogAnswerer).Assembly.Location), "seed.sql"))
             cmd.ExecuteNonQuery()
         End Using
         Using conn = db.OpenConnection(), cmd = conn.CreateCommand()
@@ -59,7 +59,10 @@ Module TestSupport
     ''' <summary>The dashboard as frmLogin opens it, shown on this thread with an empty saved layout.</summary>
     Public Function OpenDashboard(sync As cDatabaseSync, iLoginID As Integer, Optional bKeepLayout As Boolean = False) As frmMusterDashboard
         UseWinFormsContext()
-        If Not bKeepLayout Then AppSetting("FormLocations") = ""
+        If Not bKeepLayout Then
+            AppSetting("FormLocations") = ""
+            AppSetting("FormSize") = New Size(1024, 740)
+        End If
         Dim frm As New frmMusterDashboard(sync, iLoginID)
         frm.Show()
         Pump()
