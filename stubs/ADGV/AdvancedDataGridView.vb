@@ -11,7 +11,6 @@ Namespace Zuby.ADGV
         Inherits DataGridView
 
         Private m_filterAndSortEnabled As Boolean = True
-        Private ReadOnly m_dateAndTimeFilterColumns As New HashSet(Of DataGridViewColumn)
 
         Public Property FilterStringChangedInvokeBeforeDatasourceUpdate As Boolean = True
         Public Property SortStringChangedInvokeBeforeDatasourceUpdate As Boolean = True
@@ -73,14 +72,8 @@ Namespace Zuby.ADGV
             Return Nothing
         End Function
 
-        ''' <summary>Recorded only: there is no filter menu to offer date-and-time filtering in.</summary>
+        ''' <summary>Nothing to do: there is no filter menu to offer date-and-time filtering in.</summary>
         Public Sub SetFilterDateAndTimeEnabled(column As DataGridViewColumn, enabled As Boolean)
-            If column Is Nothing Then Return
-            If enabled Then
-                m_dateAndTimeFilterColumns.Add(column)
-            Else
-                m_dateAndTimeFilterColumns.Remove(column)
-            End If
         End Sub
 
         ''' <summary>Removes the sort on the column (if the grid is sorted by it) and resets its sort mode.</summary>

@@ -188,30 +188,16 @@ Namespace BrightIdeasSoftware
             End If
         End Sub
 
-        ''' <summary>Value of a public property or field (case-insensitive; "a.b" follows a path), or Nothing.</summary>
+        ''' <summary>Value of the model's public property of that name (case-insensitive), or Nothing.</summary>
         Private Shared Function GetAspect(model As Object, aspectName As String) As Object
-            If String.IsNullOrEmpty(aspectName) Then Return Nothing
-            Dim value As Object = model
-            For Each part As String In aspectName.Split("."c)
-                If value Is Nothing Then Return Nothing
-                Dim flags As BindingFlags = BindingFlags.Public Or BindingFlags.Instance
-                Dim prop As PropertyInfo = value.GetType().GetProperties(flags).FirstOrDefault(
-                    Function(p) String.Equals(p.Name, part, StringComparison.OrdinalIgnoreCase) AndAlso p.GetIndexParameters().Length = 0)
-                Dim field As FieldInfo = value.GetType().GetFields(flags).FirstOrDefault(
-                    Function(f) String.Equals(f.Name, part, StringComparison.OrdinalIgnoreCase))
-                Try
-                    If prop IsNot Nothing Then
-                        value = prop.GetValue(value, Nothing)
-                    ElseIf field IsNot Nothing Then
-                        value = field.GetValue(value)
-                    Else
-                        Return Nothing
-                    End If
-                Catch ex As TargetInvocationException
-                    Return Nothing
-                End Try
-            Next
-            Return value
+            If model Is Nothing OrElse String.IsNullOrEmpty(aspectName) Then Return Nothing
+            Dim prop As PropertyInfo = model.GetType().GetProperty(aspectName, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
+            If prop Is Nothing Then Return Nothing
+            Try
+                Return prop.GetValue(model, Nothing)
+            Catch ex As TargetInvocationException
+                Return Nothing
+            End Try
         End Function
 
         ''' <summary>Compares aspect values: Nothing first, same-type comparables directly, else as text.</summary>

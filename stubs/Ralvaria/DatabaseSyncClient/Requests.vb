@@ -6,11 +6,8 @@ Namespace Ralvaria.DatabaseSyncClient
 
     ''' <summary>A queued request: its type and a JSON payload.</summary>
     Public Class cBaseRequest
-        Public Property request_type As String = ""
-        Public Property payload As String = "{}"
-
-        Public Sub New()
-        End Sub
+        Public Property request_type As String
+        Public Property payload As String
 
         Public Sub New(sRequestType As String, sPayload As String)
             request_type = sRequestType
@@ -21,13 +18,9 @@ Namespace Ralvaria.DatabaseSyncClient
     ''' <summary>Ends the muster at a site; the server then deletes the site's muster_activities.</summary>
     Public Class cFinishMusterRequest
         Inherits cBaseRequest
-        Public ReadOnly Property muster_site_id As Integer
-        Public ReadOnly Property user_id As Integer
 
         Public Sub New(iSiteID As Integer, iUserID As Integer)
             MyBase.New("finish_muster", JsonConvert.SerializeObject(New Dictionary(Of String, Integer) From {{"muster_site_id", iSiteID}, {"user_id", iUserID}}))
-            muster_site_id = iSiteID
-            user_id = iUserID
         End Sub
     End Class
 End Namespace

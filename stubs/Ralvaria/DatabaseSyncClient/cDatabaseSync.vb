@@ -449,8 +449,7 @@ Namespace Ralvaria.DatabaseSyncClient
         Private Shared Function Norm(o As Object) As String
             If o Is Nothing OrElse IsDBNull(o) Then Return ChrW(0)
             If TypeOf o Is Byte() Then Return Convert.ToBase64String(CType(o, Byte()))
-            If TypeOf o Is Double OrElse TypeOf o Is Single Then Return CDbl(o).ToString("R", CultureInfo.InvariantCulture)
-            If TypeOf o Is Boolean Then Return If(CBool(o), "1", "0")
+            If TypeOf o Is Double Then Return CDbl(o).ToString("R", CultureInfo.InvariantCulture)
             If TypeOf o Is IFormattable Then Return CType(o, IFormattable).ToString(Nothing, CultureInfo.InvariantCulture)
             Return o.ToString()
         End Function

@@ -34,12 +34,6 @@ Namespace Ralvaria.Mapping
             iHeight = img.Height
         End Sub
 
-        Public ReadOnly Property ZoomPercent As Integer
-            Get
-                Return m_iZoomPercent
-            End Get
-        End Property
-
         ''' <summary>Remembers the zoom used for drawing and hit detection (at least 1%).</summary>
         Public Sub ZoomImage(iPercent As Integer)
             m_iZoomPercent = Math.Max(1, iPercent)

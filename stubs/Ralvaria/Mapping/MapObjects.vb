@@ -11,15 +11,6 @@ Namespace Ralvaria.Mapping
         Public Property point As PointF
         Public Property latitude As Double
         Public Property longitude As Double
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(pt As PointF, dLatitude As Double, dLongitude As Double)
-            point = pt
-            latitude = dLatitude
-            longitude = dLongitude
-        End Sub
     End Class
 
     ''' <summary>A box on the map (zone or reader) with a name and a count.</summary>

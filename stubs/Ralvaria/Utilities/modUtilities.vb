@@ -27,7 +27,6 @@ Namespace Ralvaria.Utilities
         Public Function NullToInteger(o As Object) As Integer
             If o Is Nothing OrElse IsDBNull(o) Then Return 0
             Dim d As Double
-            If TypeOf o Is Boolean Then Return If(CBool(o), 1, 0)
             Return If(Double.TryParse(o.ToString(), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, d), CInt(d), 0)
         End Function
 
