@@ -8,15 +8,8 @@ Public Class DataViewAndReportTests
 
     Public Sub New()
         m_sync = OpenDemoSync()
-        m_sync.GetDatabase("").ExecuteNonQuery("INSERT INTO muster_activities (muster_site_id, reader_id, user_id, zone_start_id, zone_end_id, timestamp) VALUES " &
-                                               "(1, 1, 3, 2, 5, '2024-06-03 09:00:00'), (1, 1, 4, 2, 5, '2024-06-03 09:01:00'), (1, 2, 1, 3, 5, '2024-06-03 09:02:00')")
+        AddMusterScans(m_sync.GetDatabase(""))
     End Sub
-
-    Private Shared Function OpenDataView(dash As frmMusterDashboard) As frmMusterMapDataView
-        CType(dash.g_lstMapsViewForms(0).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
-        Pump()
-        Return dash.g_lstDataViewForms(0)
-    End Function
 
     Private Shared Function Rows(olv As ObjectListView) As String()
         Return olv.Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))).ToArray()
@@ -40,7 +33,7 @@ Public Class DataViewAndReportTests
     <Fact>
     Public Sub DataViewListsReadersZonesAndSummariesWithTotalsLast()
         Dim dash = OpenDashboard(m_sync, 1)
-        Dim dv = OpenDataView(dash)
+        Dim dv = ShowDataView(dash, dash.g_lstMapsViewForms(0))
         Assert.Equal({"Muster Point A|2|0|2", "Muster Point B|1|0|1", "Total|3|0|3"}, Rows(Olv(dv, "olvMusterReaders")))
         Assert.Equal({"Building B Lobby|1", "Office|3", "Plant|6", "Warehouse|3", "Total|13"}, Rows(Olv(dv, "olvZones")))
         Dim summaries = Olv(dv, "olvSummaries")
@@ -55,7 +48,7 @@ Public Class DataViewAndReportTests
     Public Sub AFailingHazardSummaryReadsMinusOneAndIsNotRed()
         m_sync.GetDatabase("").ExecuteNonQuery("UPDATE map_view_summaries SET query_sql='SELECT user_id FROM no_such_table' WHERE id=3")
         Dim dash = OpenDashboard(m_sync, 1)
-        Dim summaries = Olv(OpenDataView(dash), "olvSummaries")
+        Dim summaries = Olv(ShowDataView(dash, dash.g_lstMapsViewForms(0)), "olvSummaries")
         Assert.Equal("Not Mustered|-1", Rows(summaries)(2))
         Assert.NotEqual(Color.Red, summaries.Items(2).SubItems(1).BackColor)
         dash.Close()
@@ -64,10 +57,8 @@ Public Class DataViewAndReportTests
     <Fact>
     Public Sub EmptyListsCollapseAndViewsWithoutMusterSiteHideFinishMuster()
         Dim dash = OpenDashboard(m_sync, 1)
-        CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem).DropDownItems(1).PerformClick()
-        CType(dash.g_lstMapsViewForms(1).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
-        Pump()
-        Dim dv = dash.g_lstDataViewForms.Single(Function(f) f.GetMapViewID() = 2)
+        MenuItem(dash, "MapViewToolStripMenuItem").DropDownItems(1).PerformClick()
+        Dim dv = ShowDataView(dash, dash.g_lstMapsViewForms(1))
         Dim split = CType(dv.Controls.Find("splitContainterZonesMusterReaders", True)(0), SplitContainer)
         Assert.True(split.Panel1Collapsed)
         Assert.False(split.Panel2Collapsed)
@@ -78,7 +69,7 @@ Public Class DataViewAndReportTests
     <Fact>
     Public Sub DoubleClickInTheDataViewOpensTheRowsDetailsReport()
         Dim dash = OpenDashboard(m_sync, 1)
-        Dim dv = OpenDataView(dash)
+        Dim dv = ShowDataView(dash, dash.g_lstMapsViewForms(0))
         For Each pair In {("olvMusterReaders", 0), ("olvZones", 1), ("olvZones", 4), ("olvSummaries", 2)}
             Dim list = Olv(dv, pair.Item1)
             list.Items(pair.Item2).Selected = True

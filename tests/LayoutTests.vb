@@ -5,17 +5,12 @@ Imports WeifenLuo.WinFormsUI.Docking
 <Collection("Program database")>
 Public Class LayoutTests
 
-    Private Shared Function FileMenu(dash As frmMusterDashboard) As ToolStripMenuItem
-        Return CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("mnuFile"), ToolStripMenuItem)
-    End Function
-
     <Fact>
     Public Sub SavedLayoutAndWindowPlaceComeBackAtTheNextStart()
         Dim sync = OpenDemoSync()
         Dim dash = OpenDashboard(sync, 1)
-        Dim menu = CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem)
-        CType(dash.g_lstMapsViewForms(0).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
-        menu.DropDownItems(1).PerformClick()
+        ShowDataView(dash, dash.g_lstMapsViewForms(0))
+        MenuItem(dash, "MapViewToolStripMenuItem").DropDownItems(1).PerformClick()
         dash.ShowDetails(MapViewObjectData.RecordType.Zone, 3, CType(GetField(dash.g_lstMapsViewForms(0), "m_mapView"), MapViewData))
         Pump()
         dash.SavePanelLocationsToMySettings()
@@ -37,9 +32,8 @@ Public Class LayoutTests
     Public Sub ARestoredLayoutKeepsOnlyTheUsersPermittedMapViews()
         Dim sync = OpenDemoSync()
         Dim dash = OpenDashboard(sync, 1)
-        CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem).DropDownItems(1).PerformClick()
-        CType(dash.g_lstMapsViewForms(1).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
-        Pump()
+        MenuItem(dash, "MapViewToolStripMenuItem").DropDownItems(1).PerformClick()
+        ShowDataView(dash, dash.g_lstMapsViewForms(1))
         dash.SavePanelLocationsToMySettings()
         dash.Close()
 
@@ -52,7 +46,7 @@ Public Class LayoutTests
     <Fact>
     Public Sub ListsPaneHidesAndShowsFromTheFileMenu()
         Dim dash = OpenDashboard(OpenDemoSync(), 1)
-        Dim item = FileMenu(dash).DropDownItems("ShowListsUpdateToolStripMenuItem")
+        Dim item = MenuItem(dash, "mnuFile").DropDownItems("ShowListsUpdateToolStripMenuItem")
         Assert.Equal(DockState.DockLeftAutoHide, dash.g_frmUpdateLists.DockState)
         item.PerformClick()
         Assert.True(dash.g_frmUpdateLists.Visible)
@@ -68,8 +62,7 @@ Public Class LayoutTests
     Public Sub PanesOpenAsTabsAndClose()
         Dim dash = OpenDashboard(OpenDemoSync(), 1)
         Dim dock = CType(dash.Controls("dockMain"), DockPanel)
-        CType(dash.g_lstMapsViewForms(0).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
-        Pump()
+        ShowDataView(dash, dash.g_lstMapsViewForms(0))
         Assert.Equal({"Main Site", "Main Site"}, dock.Documents.Cast(Of DockContent).Select(Function(d) d.Text).ToArray())
         Dim pane = dash.g_lstDataViewForms(0).Pane
         Assert.Same(dash.g_lstDataViewForms(0), pane.ActiveContent)
@@ -79,7 +72,7 @@ Public Class LayoutTests
         Pump()
         Assert.Empty(dash.g_lstDataViewForms)
         Assert.Single(dock.Documents)
-        FileMenu(dash).DropDownItems("ExitToolStripMenuItem").PerformClick()
+        MenuItem(dash, "mnuFile").DropDownItems("ExitToolStripMenuItem").PerformClick()
         Pump()
         Assert.True(dash.IsDisposed OrElse Not dash.Visible)
     End Sub

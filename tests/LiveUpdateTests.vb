@@ -18,12 +18,6 @@ Public Class LiveUpdateTests
         m_dash = OpenDashboard(m_sync, 1)
     End Sub
 
-    Private Function OpenDataView() As frmMusterMapDataView
-        CType(m_dash.g_lstMapsViewForms(0).Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
-        Pump()
-        Return m_dash.g_lstDataViewForms(0)
-    End Function
-
     Private Function Zones(mv As frmMusterMapView) As Dictionary(Of String, MapZoneRect)
         Return CType(GetField(mv, "m_MapInfo"), MapInformation).lstMapZoneRect.ToDictionary(Function(z) z.data.name)
     End Function
@@ -45,13 +39,12 @@ Public Class LiveUpdateTests
     End Sub
 
     Private Function MenuTexts() As String()
-        Dim menu = CType(CType(m_dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem)
-        Return menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray()
+        Return MenuItem(m_dash, "MapViewToolStripMenuItem").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray()
     End Function
 
     <Fact>
     Public Sub AUserMovingZoneChangesTheCountsAndTheBoxBlinks()
-        Dim dv = OpenDataView()
+        Dim dv = ShowDataView(m_dash, m_dash.g_lstMapsViewForms(0))
         m_db.ExecuteNonQuery("UPDATE users_last_zone SET zone_id=2 WHERE id=1")
         FromSyncThread(Sub() m_dash.ListUpdatedHandler("users_last_zone", 8, Ids(), Ids(1), Ids()))
         FromSyncThread(Sub() m_dash.SynchDoneHandler())
@@ -83,7 +76,7 @@ Public Class LiveUpdateTests
 
     <Fact>
     Public Sub MusterStartsFlashesAndFinishMusterEndsIt()
-        Dim dv = OpenDataView()
+        Dim dv = ShowDataView(m_dash, m_dash.g_lstMapsViewForms(0))
         Dim btnFinish = CType(dv.Controls.Find("btnFinishMuster", True)(0), Button)
         Assert.False(btnFinish.Enabled)
         ' A scan at a muster reader, with the user's move into the muster area.

@@ -9,8 +9,7 @@ Public Class MapViewTests
 
     Public Sub New()
         m_sync = OpenDemoSync()
-        m_sync.GetDatabase("").ExecuteNonQuery("INSERT INTO muster_activities (muster_site_id, reader_id, user_id, zone_start_id, zone_end_id, timestamp) VALUES " &
-                                               "(1, 1, 3, 2, 5, '2024-06-03 09:00:00'), (1, 1, 4, 2, 5, '2024-06-03 09:01:00'), (1, 2, 1, 3, 5, '2024-06-03 09:02:00')")
+        AddMusterScans(m_sync.GetDatabase(""))
         m_dash = OpenDashboard(m_sync, 1)
     End Sub
 
@@ -19,17 +18,13 @@ Public Class MapViewTests
         Return info.lstMapZoneRect.ToDictionary(Function(z) z.data.name, Function(z) z.count)
     End Function
 
-    Private Function MapViewMenu() As ToolStripMenuItem
-        Return CType(CType(m_dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem)
-    End Function
-
     <Fact>
     Public Sub DashboardOpensTheFirstMapViewAndTheMenuOpensOrReactivatesOthers()
         Assert.Equal({1}, m_dash.g_lstMapsViewForms.Select(Function(f) f.GetMapViewID()).ToArray())
-        MapViewMenu().DropDownItems(1).PerformClick()
+        MenuItem(m_dash, "MapViewToolStripMenuItem").DropDownItems(1).PerformClick()
         Pump()
         Assert.Equal({1, 2}, m_dash.g_lstMapsViewForms.Select(Function(f) f.GetMapViewID()).ToArray())
-        MapViewMenu().DropDownItems(0).PerformClick()
+        MenuItem(m_dash, "MapViewToolStripMenuItem").DropDownItems(0).PerformClick()
         Pump()
         Assert.Equal(2, m_dash.g_lstMapsViewForms.Count)
         Assert.Same(m_dash.g_lstMapsViewForms(0), CType(m_dash.Controls("dockMain"), WeifenLuo.WinFormsUI.Docking.DockPanel).ActiveDocument)

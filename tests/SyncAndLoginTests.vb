@@ -89,7 +89,7 @@ Public Class SyncAndLoginTests
             Using New DialogAnswerer(Sub(f)
                                          If TypeOf f Is frmMusterDashboard Then
                                              sDashboardTitle = f.Text
-                                             CType(CType(f.Controls("MenuStrip1"), MenuStrip).Items("mnuFile"), ToolStripMenuItem).DropDownItems("LogoutToolStripMenuItem").PerformClick()
+                                             MenuItem(f, "mnuFile").DropDownItems("LogoutToolStripMenuItem").PerformClick()
                                          End If
                                      End Sub)
                 frm.Controls("txtPassword").Text = "admin"
@@ -134,12 +134,12 @@ Public Class SyncAndLoginTests
     Public Sub DashboardReadsTheSignedInUsersPermittedMapViews()
         Dim sync = OpenDemoSync()
         Dim dash = OpenDashboard(sync, 2)
-        Dim menu = CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem)
+        Dim menu = MenuItem(dash, "MapViewToolStripMenuItem")
         Assert.Equal({"Main Site"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray())
         dash.Close()
 
         dash = OpenDashboard(sync, 1)
-        menu = CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("MapViewToolStripMenuItem"), ToolStripMenuItem)
+        menu = MenuItem(dash, "MapViewToolStripMenuItem")
         Assert.Equal({"Main Site", "Building B"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray())
         dash.Close()
     End Sub
@@ -169,7 +169,7 @@ Public Class SyncAndLoginTests
                 cmd.CommandText = "UPDATE zones SET name='Yard' WHERE id=6"
                 cmd.ExecuteNonQuery()
             End Using
-            CType(dash.Controls("MenuStrip1"), MenuStrip).Items("SynchronizeNowToolStripMenuItem").PerformClick()
+            MenuItem(dash, "SynchronizeNowToolStripMenuItem").PerformClick()
             Assert.True(Pump(Function() CStr(db.ExecuteScalarQuery("SELECT name FROM zones WHERE id=6")) = "Yard", 3000))
             dash.Close()
         Finally
@@ -203,7 +203,7 @@ Public Class SyncAndLoginTests
                                          CType(f.Controls("btnOK"), Button).PerformClick()
                                      End If
                                  End Sub)
-            CType(CType(dash.Controls("MenuStrip1"), MenuStrip).Items("mnuFile"), ToolStripMenuItem).DropDownItems("mnuSettings").PerformClick()
+            MenuItem(dash, "mnuFile").DropDownItems("mnuSettings").PerformClick()
         End Using
         Assert.Equal("7", sync.GetSettings("").ReaderID)
         Assert.Equal(1, dash.g_lstMapsViewForms.Count)

@@ -23,6 +23,12 @@ Module TestSupport
         Return sync
     End Function
 
+    ''' <summary>A muster at site 1: users 3 and 4 scanned at reader 1, user 1 at reader 2.</summary>
+    Public Sub AddMusterScans(db As cDb)
+        db.ExecuteNonQuery("INSERT INTO muster_activities (muster_site_id, reader_id, user_id, zone_start_id, zone_end_id, timestamp) VALUES " &
+                           "(1, 1, 3, 2, 5, '2024-06-03 09:00:00'), (1, 1, 4, 2, 5, '2024-06-03 09:01:00'), (1, 2, 1, 3, 5, '2024-06-03 09:02:00')")
+    End Sub
+
     ''' <summary>Builds the server's seed database and copies the client's columns of every table.</summary>
     Public Sub CopySeed(db As cDb)
         Dim sSeedDb = Path.Combine(Path.GetTempPath(), "muster-seed-" & Guid.NewGuid().ToString("N") & ".db")
@@ -84,6 +90,18 @@ Module TestSupport
             Thread.Sleep(10)
         Loop While sw.ElapsedMilliseconds < If(bUntil Is Nothing, iMaxMs, Math.Max(iMaxMs, 15000))
         Return bUntil Is Nothing
+    End Function
+
+    ''' <summary>A top-level item of a form's menu bar (MenuStrip1).</summary>
+    Public Function MenuItem(frm As Form, sName As String) As ToolStripMenuItem
+        Return CType(CType(frm.Controls("MenuStrip1"), MenuStrip).Items(sName), ToolStripMenuItem)
+    End Function
+
+    ''' <summary>Presses a map view's Details button; returns the data view the dashboard shows for it.</summary>
+    Public Function ShowDataView(dash As frmMusterDashboard, mv As frmMusterMapView) As frmMusterMapDataView
+        CType(mv.Controls.Find("btnShowDetailsView", True)(0), Button).PerformClick()
+        Pump()
+        Return dash.g_lstDataViewForms.Single(Function(f) f.GetMapViewID() = mv.GetMapViewID())
     End Function
 
     ''' <summary>A user setting of the program (My.Settings is Friend to it).</summary>
