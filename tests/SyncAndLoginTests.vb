@@ -144,6 +144,17 @@ Public Class SyncAndLoginTests
         dash.Close()
     End Sub
 
+    ''' <summary>
+    ''' Takes the server address away and waits for the pass that sees it gone, so no merge of this
+    ''' sync is still writing when the next test replaces the database file.
+    ''' </summary>
+    Private Shared Sub StopWriting(sync As cDatabaseSync)
+        Dim iSeen = Text.RegularExpressions.Regex.Matches(ListsLog(sync), "No server address set").Count
+        sync.GetSettings("").ServerAddress = ""
+        sync.SyncNow()
+        Pump(Function() Text.RegularExpressions.Regex.Matches(ListsLog(sync), "No server address set").Count > iSeen)
+    End Sub
+
     Private Shared Function StartServer(iPort As Integer, sDbFile As String) As Process
         Dim sExe = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(DialogAnswerer).Assembly.Location), "..", "..", "..", "..", "stubs", "SyncServer", "bin", "Debug", "net48", "SyncServer.exe"))
         Dim p = Process.Start(New ProcessStartInfo("mono", """" & sExe & """ --port " & iPort & " --db """ & sDbFile & """") With {.UseShellExecute = False})
@@ -156,8 +167,9 @@ Public Class SyncAndLoginTests
         Dim iPort = FreePort()
         Dim sServerDb = Path.Combine(Path.GetTempPath(), "muster-test-server-" & iPort & ".db")
         Dim server = StartServer(iPort, sServerDb)
+        Dim sync As cDatabaseSync = Nothing
         Try
-            Dim sync = OpenDemoSync(False)
+            sync = OpenDemoSync(False)
             PointAt(sync, "127.0.0.1:" & iPort, "demo-credential")
             Dim db = sync.GetDatabase("")
             Assert.True(Pump(Function() CInt(db.ExecuteScalarQuery("SELECT COUNT(*) FROM users")) = 8))
@@ -173,6 +185,7 @@ Public Class SyncAndLoginTests
             Assert.True(Pump(Function() CStr(db.ExecuteScalarQuery("SELECT name FROM zones WHERE id=6")) = "Yard", 3000))
             dash.Close()
         Finally
+            If sync IsNot Nothing Then StopWriting(sync)
             server.Kill()
         End Try
     End Sub
