@@ -123,6 +123,12 @@ Public Class frmMusterDashboard
             My.Settings.FormWindowState = FormWindowState.Normal
         End If
         My.Settings.Save()
+        ' A closed dashboard (e.g. after Logout) no longer handles the shared sync object's events.
+        RemoveHandler m_RalvariaSync.WebsocketConnected, AddressOf HandleConnected
+        RemoveHandler m_RalvariaSync.WebsocketDisconnected, AddressOf HandleDisconnected
+        RemoveHandler m_RalvariaSync.QueueThreadUpdated, AddressOf HandleQueueThreadUpdated
+        RemoveHandler m_RalvariaSync.ListUpdated, AddressOf ListUpdatedHandler
+        RemoveHandler m_RalvariaSync.SyncDone, AddressOf SynchDoneHandler
         ' Raising the flag before the children close makes ChildFormClosed and the dock events
         ' skip saving. Otherwise, closing each pane during shutdown would overwrite the layout
         ' that was just kept.

@@ -20,7 +20,7 @@ Public Class frmMusterMapDataView
     ''' Changes to these lists trigger a full rebuild of the reader and zone lists at the end of the
     ''' sync.
     ''' </summary>
-    Private lstTablesForcingUpdates As New List(Of String)({"readers", "zones", "map_views", "map_view_objects", "users_last_zone"})
+    Private lstTablesForcingUpdates As New List(Of String)({"readers", "zones", "map_views", "map_view_objects", "users_last_zone", "muster_activities"})
 
     Public Function GetMapViewID() As Integer
         ' Requires the map view passed to the constructor to be non-Nothing.

@@ -89,8 +89,9 @@ Public Class LiveUpdateTests
         Assert.True(CBool(dv.HazardCondition))
         Assert.True(CBool(m_dash.g_lstMapsViewForms(0).HazardCondition))
         Assert.True(btnFinish.Enabled)
-        Dim reader = CType(dv.Controls.Find("olvMusterReaders", True)(0), ObjectListView).Items(0)
-        Assert.Equal({"Muster Point A", "1", "0", "1"}, reader.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(i) i.Text).ToArray())
+        Dim readers = CType(dv.Controls.Find("olvMusterReaders", True)(0), ObjectListView)
+        Dim readerRow = Function() readers.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(i) i.Text).ToArray()
+        Assert.Equal({"Muster Point A", "1", "0", "1"}, readerRow())
         Assert.Equal(1, Zones(m_dash.g_lstMapsViewForms(0))("Muster Point A").count)
         Assert.True(Pump(Function() dv.Controls.Find("lblStopWatch", True)(0).Text.StartsWith("00:02:")))
         dv.ToggleHazardConditionDisplay()
@@ -109,6 +110,7 @@ Public Class LiveUpdateTests
         Assert.False(CBool(dv.HazardCondition))
         Assert.False(btnFinish.Enabled)
         Assert.False(CBool(m_dash.g_lstMapsViewForms(0).HazardCondition))
+        Assert.Equal({"Muster Point A", "0", "0", "0"}, readerRow())
         m_dash.Close()
     End Sub
 

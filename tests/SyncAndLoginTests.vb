@@ -62,7 +62,8 @@ Public Class SyncAndLoginTests
                                             Dim sBody = New StreamReader(ctx.Request.InputStream).ReadToEnd()
                                             If ctx.Request.Url.AbsolutePath = "/api/login_check" Then SyncLock lstBodies : lstBodies.Add(sBody) : End SyncLock
                                             Dim bOK = ctx.Request.Url.AbsolutePath = "/api/login_check" AndAlso sBody = "{""username"":""admin"",""password"":""admin""}"
-                                            ctx.Response.StatusCode = If(bOK, 200, 401)
+                                            ' Sync calls get 404: each pass ends without changes and raises SyncDone.
+                                            ctx.Response.StatusCode = If(bOK, 200, If(ctx.Request.Url.AbsolutePath = "/api/login_check", 401, 404))
                                             Dim b = Text.Encoding.UTF8.GetBytes(If(bOK, "{""login_id"": 1}", "{}"))
                                             ctx.Response.OutputStream.Write(b, 0, b.Length)
                                             ctx.Response.Close()
@@ -85,20 +86,37 @@ Public Class SyncAndLoginTests
             Assert.True(Pump(Function() frm.Controls("lblLoginResult").Text.EndsWith(" Login Failed")))
             Assert.True(frm.Visible)
 
-            Dim sDashboardTitle As String = Nothing
+            ' Signed in twice; the sync's log (its Trace output) from each sign-in to a pass after it, then Logout.
+            Dim swTrace As New StringWriter
+            Dim traceLog As New TextWriterTraceListener(swTrace)
+            Dim connectedCount = Function() Text.RegularExpressions.Regex.Matches(swTrace.ToString(), "Connected to").Count
+            Dim iStart = 0, iConnected = 0
+            Dim lstLogs As New List(Of String)
+            Trace.Listeners.Add(traceLog)
             Using New DialogAnswerer(Sub(f)
                                          If TypeOf f Is frmMusterDashboard Then
-                                             sDashboardTitle = f.Text
+                                             Pump(Function() connectedCount() > iConnected)
+                                             Pump()
+                                             lstLogs.Add(swTrace.ToString().Substring(iStart))
                                              MenuItem(f, "mnuFile").DropDownItems("LogoutToolStripMenuItem").PerformClick()
                                          End If
                                      End Sub)
-                frm.Controls("txtPassword").Text = "admin"
-                CType(frm.Controls("btnLogin"), Button).PerformClick()
-                Assert.True(Pump(Function() sDashboardTitle IsNot Nothing AndAlso frm.Visible))
+                For i = 1 To 2
+                    frm.Controls("txtUserName").Text = "admin"
+                    frm.Controls("txtPassword").Text = "admin"
+                    iStart = swTrace.ToString().Length
+                    iConnected = connectedCount()
+                    CType(frm.Controls("btnLogin"), Button).PerformClick()
+                    Assert.True(Pump(Function() lstLogs.Count = i AndAlso frm.Visible))
+                    Assert.Equal("", frm.Controls("txtUserName").Text)
+                    Assert.Equal("", frm.Controls("txtPassword").Text)
+                Next
             End Using
-            Assert.Equal({"{""username"":""admin"",""password"":""wrong""}", "{""username"":""admin"",""password"":""admin""}"}, lstBodies)
-            Assert.Equal("", frm.Controls("txtUserName").Text)
-            Assert.Equal("", frm.Controls("txtPassword").Text)
+            Trace.Listeners.Remove(traceLog)
+            Assert.Equal({"{""username"":""admin"",""password"":""wrong""}", "{""username"":""admin"",""password"":""admin""}"}, lstBodies.Take(2))
+            ' The dashboard closed at Logout no longer handles the sync's events.
+            Assert.Contains("Connected to", lstLogs(1))
+            Assert.DoesNotContain("An event handler failed", lstLogs(1))
             frm.Close()
         Finally
             listener.Close()

@@ -1,5 +1,6 @@
--- Stand-in for the sync server: schema and demo data of the server's SQLite file (DESIGN section 5).
--- The tables and columns match the client's local schema (DESIGN section 4); logins also holds
+-- Stand-in for the sync server: schema and demo data of the server's SQLite file.
+-- The tables and columns match the client's local schema (the table list in
+-- stubs/Ralvaria/DatabaseSyncClient/cSyncDB.vb); logins also holds
 -- username and password, which the server never sends. Times are UTC text 'yyyy-MM-dd HH:mm:ss'.
 CREATE TABLE users (id INTEGER PRIMARY KEY, employee_no TEXT, first_name TEXT, last_name TEXT, company_id INTEGER);
 CREATE TABLE companies (id INTEGER PRIMARY KEY, name TEXT);

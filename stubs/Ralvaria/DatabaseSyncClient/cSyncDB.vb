@@ -1,5 +1,5 @@
 ' Stand-in for the maker's database sync client library (Ralvaria.DatabaseSyncClient): the local
-' SQLite database, its tables (schema of DESIGN section 4) and its migrations.
+' SQLite database, its tables (the table list below) and its migrations.
 Imports System.Data.Common
 Imports System.IO
 Imports Ralvaria.Utilities
