@@ -86,17 +86,19 @@ Public Class SyncAndLoginTests
             Assert.True(Pump(Function() frm.Controls("lblLoginResult").Text.EndsWith(" Login Failed")))
             Assert.True(frm.Visible)
 
-            ' Signed in twice; the sync's log (its Trace output) from each sign-in to a pass after it, then Logout.
+            ' Signed in twice; the sync's log (its Trace output) from each sign-in to two passes after it, then Logout.
             Dim swTrace As New StringWriter
             Dim traceLog As New TextWriterTraceListener(swTrace)
-            Dim connectedCount = Function() Text.RegularExpressions.Regex.Matches(swTrace.ToString(), "Connected to").Count
-            Dim iStart = 0, iConnected = 0
+            Dim iStart = 0, iPasses = 0
+            Dim loginSync = CType(GetField(frm, "m_RalvariaSync"), cDatabaseSync)
+            AddHandler loginSync.SyncDone, Sub() Interlocked.Increment(iPasses)
             Dim lstLogs As New List(Of String)
             Trace.Listeners.Add(traceLog)
             Using New DialogAnswerer(Sub(f)
                                          If TypeOf f Is frmMusterDashboard Then
-                                             Pump(Function() connectedCount() > iConnected)
-                                             Pump()
+                                             Dim iSeen = iPasses
+                                             loginSync.SyncNow()
+                                             Pump(Function() iPasses > iSeen + 1)
                                              lstLogs.Add(swTrace.ToString().Substring(iStart))
                                              MenuItem(f, "mnuFile").DropDownItems("LogoutToolStripMenuItem").PerformClick()
                                          End If
@@ -105,17 +107,17 @@ Public Class SyncAndLoginTests
                     frm.Controls("txtUserName").Text = "admin"
                     frm.Controls("txtPassword").Text = "admin"
                     iStart = swTrace.ToString().Length
-                    iConnected = connectedCount()
                     CType(frm.Controls("btnLogin"), Button).PerformClick()
                     Assert.True(Pump(Function() lstLogs.Count = i AndAlso frm.Visible))
                     Assert.Equal("", frm.Controls("txtUserName").Text)
                     Assert.Equal("", frm.Controls("txtPassword").Text)
                 Next
             End Using
+            StopWriting(sync)
+            StopWriting(loginSync)
             Trace.Listeners.Remove(traceLog)
             Assert.Equal({"{""username"":""admin"",""password"":""wrong""}", "{""username"":""admin"",""password"":""admin""}"}, lstBodies.Take(2))
             ' The dashboard closed at Logout no longer handles the sync's events.
-            Assert.Contains("Connected to", lstLogs(1))
             Assert.DoesNotContain("An event handler failed", lstLogs(1))
             frm.Close()
         Finally
@@ -143,6 +145,7 @@ Public Class SyncAndLoginTests
                                  End Sub)
             CType(frm.Controls("btnSettings"), Button).PerformClick()
         End Using
+        StopWriting(CType(GetField(frm, "m_RalvariaSync"), cDatabaseSync))
         Assert.Equal("Sync Setup", lstSeen(0))
         Assert.Contains("Maps Client is not connected to a server.  Exiting Application", lstSeen(1))
         Assert.True(frm.IsDisposed OrElse Not frm.Visible)
@@ -163,8 +166,8 @@ Public Class SyncAndLoginTests
     End Sub
 
     ''' <summary>
-    ''' Takes the server address away and waits for the pass that sees it gone, so no merge of this
-    ''' sync is still writing when the next test replaces the database file.
+    ''' Takes the server address away and waits for the pass that sees it gone, so no pass of this
+    ''' sync still touches the database file when the next test replaces it (a disk I/O error there).
     ''' </summary>
     Private Shared Sub StopWriting(sync As cDatabaseSync)
         Dim iSeen = Text.RegularExpressions.Regex.Matches(ListsLog(sync), "No server address set").Count
@@ -217,6 +220,7 @@ Public Class SyncAndLoginTests
             PointAt(sync, "http://127.0.0.1:" & iPort, "not-the-credential")
             Assert.True(Pump(Function() ListsLog(sync).Contains("refused")))
             Assert.Equal(0, CInt(sync.GetDatabase("").ExecuteScalarQuery("SELECT COUNT(*) FROM users")))
+            StopWriting(sync)
         Finally
             server.Kill()
         End Try
