@@ -27,7 +27,7 @@ Public Class NumberOval
         ' Clear background to transparent
         Dim rect As New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
         Me.BackColor = Color.Transparent
-        g.FillRectangle(New SolidBrush(Color.Transparent), rect)
+        g.FillRectangle(Brushes.Transparent, rect)
 
         ' Draw filled purple oval
         Dim ovalRect As New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
@@ -44,5 +44,8 @@ Public Class NumberOval
         Dim y As Single = (Me.Height - textSize.Height) / 2
 
         g.DrawString(_number.ToString(), numFont, textBrush, x, y)
+        numFont.Dispose()
+        brush.Dispose()
+        textBrush.Dispose()
     End Sub
 End Class

@@ -40,25 +40,25 @@ Public Class XPEAPIAndDatabaseInterface
         Dim sErr As String = ""
         Dim lstMapViews = GetRecordList(Of MapViewData)(sErr)
         lstMapViewData = New List(Of MapViewData)
-        For Each md In lstMapViews
+        For Each md In If(lstMapViews, New List(Of BaseData))
             lstMapViewData.Add(md)
         Next
 
-        For Each rdr In GetRecordList(Of ReaderData)(sErr)
+        For Each rdr In If(GetRecordList(Of ReaderData)(sErr), New List(Of BaseData))
             htAllReaders(rdr.id) = rdr
         Next
-        For Each zone In GetRecordList(Of ZoneData)(sErr)
+        For Each zone In If(GetRecordList(Of ZoneData)(sErr), New List(Of BaseData))
             htAllZones(zone.id) = zone
         Next
 
-        For Each rl As ReaderLocationData In GetRecordList(Of ReaderLocationData)(sErr)
+        For Each rl As ReaderLocationData In If(GetRecordList(Of ReaderLocationData)(sErr), New List(Of BaseData))
             htReaderLocations(rl.reader_id) = rl
         Next
 
         ' The join means only last-zone rows whose user still exists are loaded. Change
         ' notifications use the same join.
         Dim lstUserLastZone = GetRecordList(Of UserLastZoneData)(sErr, "users_last_zone INNER JOIN users on users.id=users_last_zone.id")
-        For Each ulz As UserLastZoneData In lstUserLastZone
+        For Each ulz As UserLastZoneData In If(lstUserLastZone, New List(Of BaseData))
             UpdateUserZone(ulz)
         Next
 
@@ -81,7 +81,7 @@ Public Class XPEAPIAndDatabaseInterface
 
     End Sub
 
-    Public Function GetMapViewSummaryResult(ByRef m As MapViewSummaryData, sErr As String) As Boolean
+    Public Function GetMapViewSummaryResult(ByRef m As MapViewSummaryData, ByRef sErr As String) As Boolean
         Dim bRes As Boolean = True
         If (m Is Nothing) Then
             sErr = "Empty Summary Request"
@@ -174,8 +174,8 @@ Public Class XPEAPIAndDatabaseInterface
             ' The API object must also implement IXPressEntryMusterAPI, or this cast throws.
             lst = CType(m_api, IXPressEntryMusterAPI).GetScannedMusterUsers(iSiteID, "", -1, sErr)
         End If
-        ' Replaces the list the per-reader scan counts read from.
-        lstAllMusterActivities = lst
+        ' Replaces the list the per-reader scan counts read from; a failed read keeps the last one.
+        If lst IsNot Nothing Then lstAllMusterActivities = lst
         Return lst
 
     End Function
@@ -208,7 +208,7 @@ Public Class XPEAPIAndDatabaseInterface
         Dim lst As List(Of MapViewObjectData) = New List(Of MapViewObjectData)
         If (Not bUseAPI) Then
 
-            Dim dt = m_db.GetDataTableBySQL("SELECT * from map_view_objects where map_view_id=" & iMapViewID, Nothing, Nothing, "")
+            Dim dt = m_db.GetDataTableBySQL("SELECT * from map_view_objects where deleted_at IS NULL and map_view_id=" & iMapViewID, Nothing, Nothing, "")
 
             If (dt IsNot Nothing) Then
                 For Each dr As DataRow In dt.Rows
@@ -216,7 +216,7 @@ Public Class XPEAPIAndDatabaseInterface
                 Next
             End If
         Else
-            ' Only objects whose deleted_at is empty are requested.
+            ' Both paths request only objects whose deleted_at is empty.
             Dim lst2 As List(Of BaseData) = m_api.FindDataObjects(ApplicationDataTypes.MapViewObjectData, "deleted_at IS NULl and map_view_id=" & iMapViewID, 0, 0, "", sErr)
             For Each td In lst2
                 lst.Add(CType(td, MapViewObjectData))
@@ -364,13 +364,14 @@ Public Class XPEAPIAndDatabaseInterface
             ElseIf (sList = "reader_locations") Then
                 ' reader
                 Dim rl = CType(GetRecordFromDB(Of ReaderLocationData)(i), ReaderLocationData)
-                htReaderLocations(rl.reader_id) = rl
+                If (rl IsNot Nothing) Then htReaderLocations(rl.reader_id) = rl
             ElseIf (sList = "users_last_zone") Then
                 ' user_zone
                 Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)"), UserLastZoneData)
                 UpdateUserZone(ulz)
             ElseIf (sList = "map_views") Then
                 Dim ulz = CType(GetRecordFromDB(Of MapViewData)(i), MapViewData)
+                If (ulz Is Nothing) Then Continue For
                 ' Insert adds only when the id is not listed yet, so a repeated notification
                 ' leaves one entry.
                 Dim bGotit As Boolean = False
@@ -396,7 +397,7 @@ Public Class XPEAPIAndDatabaseInterface
             ElseIf (sList = "reader_locations") Then
                 ' reader
                 Dim rl = CType(GetRecordFromDB(Of ReaderLocationData)(i), ReaderLocationData)
-                htReaderLocations(rl.reader_id) = rl
+                If (rl IsNot Nothing) Then htReaderLocations(rl.reader_id) = rl
             ElseIf (sList = "users_last_zone") Then
                 ' user_zone
                 Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)"), UserLastZoneData)
@@ -404,6 +405,7 @@ Public Class XPEAPIAndDatabaseInterface
             ElseIf (sList = "map_views") Then
                 Dim bGotit As Boolean = False
                 Dim ulz = CType(GetRecordFromDB(Of MapViewData)(i), MapViewData)
+                If (ulz Is Nothing) Then Continue For
                 ' Update replaces the entry in place, or adds it when it was never listed.
                 For n As Integer = 0 To lstMapViewData.Count - 1
                     If (lstMapViewData(n).id = i) Then

@@ -44,13 +44,13 @@ Public Class frmDetailsReport
         Dim m_bWrap As Boolean = True
         Dim startColumn As Integer = 0
         Dim startRow As Integer = 0
-        If Not e.FromBegin Then
+        If Not e.FromBegin AndAlso adgvDetails.CurrentCell IsNot Nothing Then
             Dim bCurrentCellAdjusted As Boolean = (adgvDetails.CurrentCell.ColumnIndex + 1 >= adgvDetails.ColumnCount)
             Dim bCurrentRowAdjusted As Boolean = (adgvDetails.CurrentCell.RowIndex + 1 >= adgvDetails.RowCount)
 
             If bCurrentCellAdjusted AndAlso bCurrentRowAdjusted Then
-                startColumn = adgvDetails.CurrentCell.ColumnIndex
-                startRow = adgvDetails.CurrentCell.RowIndex
+                startColumn = 0
+                startRow = 0
             Else
                 startColumn = If(bCurrentCellAdjusted, (0), (adgvDetails.CurrentCell.ColumnIndex + 1))
                 startRow = adgvDetails.CurrentCell.RowIndex + If(bCurrentCellAdjusted, 1, 0)
@@ -155,10 +155,10 @@ Public Class frmDetailsReport
 
         Dim result As Boolean
 
-        Dim myStream As StreamWriter = New StreamWriter(sFile)
+        Dim myStream As StreamWriter = Nothing
 
         Try
-
+            myStream = New StreamWriter(sFile)
 
             ''''Write column name
 
@@ -176,7 +176,7 @@ Public Class frmDetailsReport
                 For Each row As DataGridViewRow In dgv.Rows
                     For Each cel As DataGridViewCell In row.Cells
                         If (cel.Value IsNot Nothing) Then
-                            myStream.Write("""" + cel.Value.ToString().Replace("""", """""").Replace(",", "\,") + """")
+                            myStream.Write("""" + cel.Value.ToString().Replace("""", """""") + """")
                         End If
 
                         If (cel.OwningColumn.Index <> dgv.Columns.Count - 1) Then
@@ -199,7 +199,8 @@ Public Class frmDetailsReport
 
             MsgBox("Error Creating .csv File: " + myEx.Message)
             result = False
-
+        Finally
+            If myStream IsNot Nothing Then myStream.Dispose()
         End Try
 
         Return result

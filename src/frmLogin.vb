@@ -45,18 +45,20 @@ Public Class frmLogin
     End Function
 
     Private Sub OpenMapsClient(login As LoginResult)
-        Dim mapView As New frmMusterDashboard(m_RalvariaSync, login.login_id)
-        Hide()
-        ' An OK result from the dashboard brings the login form back; any other result closes it.
-        If mapView.ShowDialog() = DialogResult.OK Then
-            MyBase.Show()
-            Return
-        End If
+        Using mapView As New frmMusterDashboard(m_RalvariaSync, login.login_id)
+            Hide()
+            ' An OK result from the dashboard brings the login form back; any other result closes it.
+            If mapView.ShowDialog() = DialogResult.OK Then
+                MyBase.Show()
+                Return
+            End If
+        End Using
         Close()
     End Sub
 
     Private Sub btnSettings_Click(sender As Object, e As EventArgs) Handles btnSettings.Click
         Dim bChanged As Boolean = False
+        If m_RalvariaSync Is Nothing Then Exit Sub
         m_RalvariaSync.OpenSettings(bChanged)
 
         ' The settings dialog may leave the client without a credential or reader ID; the form
@@ -124,7 +126,7 @@ Public Class frmLogin
             m_RalvariaSync.GetDatabase(sMsg)
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
             bError = True
         End Try
         If Not bError Then
@@ -174,26 +176,31 @@ Public Class frmLogin
         ' Certificates are checked by belIgnoreSSL, which accepts only those with no policy
         ' errors.
         ClientOptions.RemoteCertificateValidationCallback = AddressOf belIgnoreSSL
-        Dim Client As New RestClient(ClientOptions, Nothing, Nothing, False)
+        Using Client As New RestClient(ClientOptions, Nothing, Nothing, False)
 
-        ' No serializer options, so property names keep their case, e.g.
-        ' {"username":"jdoe","password":"pw"}.
-        Dim JsonContent As String = JsonSerializer.Serialize(New LoginInfo(sUsername, sPassword), CType(Nothing, JsonSerializerOptions))
-        Dim request As New RestRequest("login_check", Method.Post)
-        request.AddBody(JsonContent, ContentType.Binary)
-
-
-        Dim response As RestResponse = Await Client.ExecuteAsync(request, Nothing)
+            ' No serializer options, so property names keep their case, e.g.
+            ' {"username":"jdoe","password":"pw"}.
+            Dim JsonContent As String = JsonSerializer.Serialize(New LoginInfo(sUsername, sPassword), CType(Nothing, JsonSerializerOptions))
+            Dim request As New RestRequest("login_check", Method.Post)
+            request.AddBody(JsonContent, ContentType.Binary)
 
 
-        ' Any non-success HTTP status falls through to a failed result with login_id -1.
-        If response.IsSuccessful Then
-            Dim json As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(response.Content)
+            Dim response As RestResponse = Await Client.ExecuteAsync(request, Nothing)
 
-            login_id = CInt(json.Item("login_id"))
-            Return New LoginResult(True, sMsg, login_id)
 
-        End If
+            ' Any non-success HTTP status, or a body that is not JSON with a login_id, falls through to
+            ' a failed result with login_id -1.
+            If response.IsSuccessful Then
+                Try
+                    Dim json As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(response.Content)
+
+                    login_id = CInt(json.Item("login_id"))
+                    Return New LoginResult(True, sMsg, login_id)
+                Catch ex As Exception
+                    sMsg = ex.Message
+                End Try
+            End If
+        End Using
 
 
         Return New LoginResult(False, sMsg, login_id)

@@ -78,9 +78,13 @@ Public Class frmMusterDashboard
                 sMsg = "Failed to get settings: " & sMsg
             End If
 
-            LoadForms()
-            Me.tmrFlashOnActiveMuster.Enabled = True
-
+            If bRet Then
+                LoadForms()
+                Me.tmrFlashOnActiveMuster.Enabled = True
+            Else
+                MsgBox(sMsg)
+                Me.Close()
+            End If
         Else
             MsgBox(sMsg)
             Me.Close()
@@ -212,6 +216,9 @@ Public Class frmMusterDashboard
         While g_lstDataViewForms.Count > 0
             Dim frm As frmMusterMapDataView = g_lstDataViewForms(0)
             RemoveDataViewForm(frm)
+        End While
+        While g_lstDetailViewForms.Count > 0
+            RemoveDetailsReportForm(g_lstDetailViewForms(0))
         End While
 
         ' Setting DockPanel to Nothing removes the entry from Contents, and that is what ends this
@@ -443,9 +450,14 @@ Public Class frmMusterDashboard
         If (String.IsNullOrEmpty(m_settings.Credential)) Or (String.IsNullOrEmpty(m_settings.ReaderID)) Then
             MsgBox("Maps Client is not connected to a server.  Exiting Application")
             Me.Close()
+            Exit Sub
         End If
+        ' The flag keeps the dock events from saving the layout while LoadForms takes the panes
+        ' down and builds them again from it.
         If bChanged Then
+            m_bLoading = True
             LoadForms()
+            m_bLoading = False
         End If
     End Sub
 
@@ -883,7 +895,7 @@ Public Class frmMusterDashboard
 
             Case MapViewObjectData.RecordType.Summary
                 Dim s = GetSummaryRecord(recordId)
-                Dim userSelectIDs = ""
+                Dim userSelectIDs = "NULL"
                 If s IsNot Nothing Then
                     ' The summary's query_sql must return user ids for the IN list.
                     ' REPLACE_MAP_VIEW_ID in it is replaced with this map view's id.
@@ -904,7 +916,7 @@ Public Class frmMusterDashboard
 
     ''' <summary>
     ''' Always opens a new pane, even if one with the same arguments is already open. Errors while
-    ''' creating or showing it are swallowed.
+    ''' creating or showing it are shown in a message box.
     ''' </summary>
     Public Sub ShowDetails(rt As MapViewObjectData.RecordType, id As Integer, mapView As MapViewData)
 
@@ -916,7 +928,7 @@ Public Class frmMusterDashboard
             frm.Show(dockMain, WeifenLuo.WinFormsUI.Docking.DockState.Document)
             AddDetailsReportForm(frm)
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub

@@ -238,7 +238,7 @@ Public Class frmMusterMapDataView
     End Sub
 
     Private Sub RemoveMapViewSummary(ByVal mID As Integer)
-        olvSummaries.RemoveObject(m_htSelecteMapViewObjects(mID))
+        olvSummaries.RemoveObject(olvSummaries.Objects.OfType(Of MapViewSummaryData).FirstOrDefault(Function(s) s.id = mID))
     End Sub
 
     Private Sub RefreshAllDataViews()

@@ -182,10 +182,10 @@ Public Class frmMusterMapView
     End Sub
 
     Private Function ByteArrayToImage(byteArrayIn As Byte()) As Image
-        Using ms = New IO.MemoryStream(byteArrayIn)
-            Dim returnImage As Image = Image.FromStream(ms)
-            Return returnImage
-        End Using
+        ' GDI+ reads the image from its stream while it is drawn, so the stream stays open with it.
+        Dim ms = New IO.MemoryStream(byteArrayIn)
+        Dim returnImage As Image = Image.FromStream(ms)
+        Return returnImage
     End Function
 
     Private Sub LoadMapPicture(md As MapData, lstMapViewObjects As List(Of MapViewObjectData))

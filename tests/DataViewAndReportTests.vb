@@ -109,11 +109,17 @@ Public Class DataViewAndReportTests
             Assert.Equal("Department", grid.CurrentCell.OwningColumn.HeaderText)
         Next
         Assert.Equal({0, 1, 2, 0}, found)
+
+        ' With no current cell the search starts at the first row.
+        grid.CurrentCell = Nothing
+        bar.Items.Cast(Of ToolStripItem).Single(Function(b) b.Text = "Find next").PerformClick()
+        Assert.Equal(0, grid.CurrentCell.RowIndex)
         dash.Close()
     End Sub
 
     <Fact>
     Public Sub SaveWritesTheGridAsCsv()
+        m_sync.GetDatabase("").ExecuteNonQuery("UPDATE users SET first_name='Peter, Jr.' WHERE id=3")
         Dim dash = OpenDashboard(m_sync, 2)
         Dim report = OpenReport(dash, MapViewObjectData.RecordType.MusterReader, 1)
         Dim sFile = Path.GetTempFileName()
@@ -121,7 +127,17 @@ Public Class DataViewAndReportTests
         Dim lines = File.ReadAllLines(sFile)
         Assert.Equal("Last Name,First Name,Timestamp", lines(0))
         Assert.Equal(3, lines.Length)
-        Assert.StartsWith("""Brown"",""Peter"",""", lines(1))
+        Assert.StartsWith("""Brown"",""Peter, Jr."",""", lines(1))
+
+        ' A file that cannot be created gives the error message and False.
+        Dim lstMessages As New List(Of String)
+        Using New DialogAnswerer(Sub(f)
+                                     lstMessages.Add(MessageText(f))
+                                     f.Close()
+                                 End Sub)
+            Assert.False(report.ExportGridDataToCSV(Path.Combine(sFile, "no-such-folder", "out.csv"), CType(report.Controls("adgvDetails"), DataGridView)))
+        End Using
+        Assert.Contains("Error Creating .csv File", lstMessages.Single())
         dash.Close()
     End Sub
 

@@ -39,6 +39,10 @@ Public Class DatabaseInterfaceTests
         Assert.Equal("Muster Point B", CType(lst.Single(Function(o) o.id = 5).RecordData, ReaderData).name)
         Assert.Equal("Front Door", CType(lst.Single(Function(o) o.id = 6).RecordData, ReaderData).name)
         Assert.Equal(2, lst.Single(Function(o) o.id = 7).child_map_view_id)
+
+        ' A soft-deleted object is left out.
+        m_db.ExecuteNonQuery("UPDATE map_view_objects SET deleted_at='2024-06-03 09:00:00' WHERE id=7")
+        Assert.Equal({1, 2, 3, 4, 5, 6}, m_api.GetMapViewObjects(1).Select(Function(o) o.id).OrderBy(Function(i) i).ToArray())
     End Sub
 
     <Fact>

@@ -62,9 +62,11 @@ Public Class SyncAndLoginTests
                                             Dim sBody = New StreamReader(ctx.Request.InputStream).ReadToEnd()
                                             If ctx.Request.Url.AbsolutePath = "/api/login_check" Then SyncLock lstBodies : lstBodies.Add(sBody) : End SyncLock
                                             Dim bOK = ctx.Request.Url.AbsolutePath = "/api/login_check" AndAlso sBody = "{""username"":""admin"",""password"":""admin""}"
+                                            ' A success status whose body is not JSON.
+                                            Dim bPage = sBody.Contains("""password"":""page""")
                                             ' Sync calls get 404: each pass ends without changes and raises SyncDone.
-                                            ctx.Response.StatusCode = If(bOK, 200, If(ctx.Request.Url.AbsolutePath = "/api/login_check", 401, 404))
-                                            Dim b = Text.Encoding.UTF8.GetBytes(If(bOK, "{""login_id"": 1}", "{}"))
+                                            ctx.Response.StatusCode = If(bOK OrElse bPage, 200, If(ctx.Request.Url.AbsolutePath = "/api/login_check", 401, 404))
+                                            Dim b = Text.Encoding.UTF8.GetBytes(If(bOK, "{""login_id"": 1}", If(bPage, "<html></html>", "{}")))
                                             ctx.Response.OutputStream.Write(b, 0, b.Length)
                                             ctx.Response.Close()
                                         Catch
@@ -82,6 +84,11 @@ Public Class SyncAndLoginTests
             Pump()
             frm.Controls("txtUserName").Text = "admin"
             frm.Controls("txtPassword").Text = "wrong"
+            CType(frm.Controls("btnLogin"), Button).PerformClick()
+            Assert.True(Pump(Function() frm.Controls("lblLoginResult").Text.EndsWith(" Login Failed")))
+            Assert.True(frm.Visible)
+            frm.Controls("lblLoginResult").Text = ""
+            frm.Controls("txtPassword").Text = "page"
             CType(frm.Controls("btnLogin"), Button).PerformClick()
             Assert.True(Pump(Function() frm.Controls("lblLoginResult").Text.EndsWith(" Login Failed")))
             Assert.True(frm.Visible)
@@ -116,7 +123,7 @@ Public Class SyncAndLoginTests
             StopWriting(sync)
             StopWriting(loginSync)
             Trace.Listeners.Remove(traceLog)
-            Assert.Equal({"{""username"":""admin"",""password"":""wrong""}", "{""username"":""admin"",""password"":""admin""}"}, lstBodies.Take(2))
+            Assert.Equal({"{""username"":""admin"",""password"":""wrong""}", "{""username"":""admin"",""password"":""page""}", "{""username"":""admin"",""password"":""admin""}"}, lstBodies.Take(3))
             ' The dashboard closed at Logout no longer handles the sync's events.
             Assert.DoesNotContain("An event handler failed", lstLogs(1))
             frm.Close()
@@ -231,6 +238,7 @@ Public Class SyncAndLoginTests
         Dim sync = OpenDemoSync()
         Dim dash = OpenDashboard(sync, 1)
         Dim first = dash.g_lstMapsViewForms(0)
+        ShowDataView(dash, first)
         Using New DialogAnswerer(Sub(f)
                                      If f.Text = "Sync Setup" Then
                                          f.Controls("txtCredential").Text = "demo-credential"
@@ -243,6 +251,8 @@ Public Class SyncAndLoginTests
         Assert.Equal("7", sync.GetSettings("").ReaderID)
         Assert.Equal(1, dash.g_lstMapsViewForms.Count)
         Assert.NotSame(first, dash.g_lstMapsViewForms(0))
+        ' The saved layout, data view included, is built again.
+        Assert.Equal(1, dash.g_lstDataViewForms.Count)
         dash.Close()
     End Sub
 End Class

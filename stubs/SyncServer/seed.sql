@@ -21,7 +21,7 @@ CREATE TABLE maps (id INTEGER PRIMARY KEY, name TEXT, ba_image BLOB, reference_p
 CREATE TABLE map_views (id INTEGER PRIMARY KEY, name TEXT, map_id INTEGER, muster_site_id INTEGER);
 CREATE TABLE map_view_objects (id INTEGER PRIMARY KEY, map_view_id INTEGER, record_type INTEGER, record_id INTEGER, name TEXT,
     map_loc_x DOUBLE, map_loc_y DOUBLE, width INTEGER, height INTEGER, z_order INTEGER, fore_color INTEGER, back_color INTEGER,
-    fixed_location INTEGER, child_map_view_id INTEGER, exclude_from_details INTEGER);
+    fixed_location INTEGER, child_map_view_id INTEGER, exclude_from_details INTEGER, deleted_at TEXT);
 CREATE TABLE map_view_summaries (id INTEGER PRIMARY KEY, map_view_id INTEGER, name TEXT, query_sql TEXT, display_order INTEGER, is_hazard_condition INTEGER);
 CREATE TABLE muster_sites (id INTEGER PRIMARY KEY, name TEXT);
 CREATE TABLE muster_sites_monitored_zones (id INTEGER PRIMARY KEY, muster_site_id INTEGER, zone_id INTEGER);

@@ -44,7 +44,7 @@ Namespace Ralvaria.DatabaseSyncClient
         Public ReadOnly MapViews As New cSyncTable("map_views", ID & "name TEXT, map_id INTEGER, muster_site_id INTEGER")
         Public ReadOnly MapViewObjects As New cSyncTable("map_view_objects", ID & "map_view_id INTEGER, record_type INTEGER, record_id INTEGER, name TEXT, " &
             "map_loc_x DOUBLE, map_loc_y DOUBLE, width INTEGER, height INTEGER, z_order INTEGER, fore_color INTEGER, back_color INTEGER, " &
-            "fixed_location INTEGER, child_map_view_id INTEGER, exclude_from_details INTEGER")
+            "fixed_location INTEGER, child_map_view_id INTEGER, exclude_from_details INTEGER, deleted_at TEXT")
         Public ReadOnly MapViewSummariesTable As New cSyncTable("map_view_summaries", ID & "map_view_id INTEGER, name TEXT, query_sql TEXT, display_order INTEGER, is_hazard_condition INTEGER")
         Public ReadOnly MusterSites As New cSyncTable("muster_sites", ID & "name TEXT")
         Public ReadOnly MusterSitesMonitoredZones As New cSyncTable("muster_sites_monitored_zones", ID & "muster_site_id INTEGER, zone_id INTEGER")
