@@ -333,7 +333,7 @@ Public Class frmMusterMapView
             If sList = "map_view_objects" Then
                 For Each mvoInsertedID In lstInserted
                     Dim mvo As MapViewObjectData = m_sharedAPI.GetRecordFromDB(Of MapViewObjectData)(mvoInsertedID, "")
-                    If mvo.map_view_id = m_mapView.id Then
+                    If mvo.map_view_id = m_mapView.id AndAlso mvo.deleted_at = "" Then
                         m_htSelecteMapViewObjects.Item(mvoInsertedID) = mvo
                     End If
                 Next
@@ -342,6 +342,8 @@ Public Class frmMusterMapView
                     If mvo.map_view_id = m_mapView.id Then
                         m_htSelecteMapViewObjects.Item(mvoUpdateID) = mvo
                     End If
+                    ' A soft-deleted object leaves the map, as GetMapViewObjects leaves it out.
+                    If mvo.deleted_at <> "" Then m_htSelecteMapViewObjects.Remove(mvoUpdateID)
                 Next
 
                 For Each mvoRemoveID In lstRemoved

@@ -59,6 +59,15 @@ Public Class LiveUpdateTests
     End Sub
 
     <Fact>
+    Public Sub ASoftDeletedObjectLeavesTheMap()
+        m_db.ExecuteNonQuery("UPDATE map_view_objects SET deleted_at='2024-06-03 09:00:00' WHERE id=7")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_view_objects", 8, Ids(), Ids(7), Ids()))
+        FromSyncThread(Sub() m_dash.SynchDoneHandler())
+        Assert.Equal({"Muster Point A", "Muster Point B", "Office", "Plant", "Warehouse"}, Zones(m_dash.g_lstMapsViewForms(0)).Keys.OrderBy(Function(k) k).ToArray())
+        m_dash.Close()
+    End Sub
+
+    <Fact>
     Public Sub MapViewsAreAddedRenamedAndRemovedInTheMenu()
         m_db.ExecuteNonQuery("INSERT INTO map_views (id, name, map_id, muster_site_id) VALUES (3, 'Yard', 1, 0)")
         FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 3, Ids(3), Ids(), Ids()))

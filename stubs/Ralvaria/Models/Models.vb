@@ -64,6 +64,8 @@ Namespace Ralvaria.Models
         Public Property fixed_location As Boolean
         Public Property child_map_view_id As Integer
         Public Property exclude_from_details As Boolean
+        ''' <summary>Set when the object was deleted on the server; "" while it stands.</summary>
+        Public Property deleted_at As String
         ''' <summary>The reader or zone record, set by the program.</summary>
         Public Property RecordData As BaseData
 
@@ -83,6 +85,7 @@ Namespace Ralvaria.Models
             fixed_location = GetBool(dr, "fixed_location")
             child_map_view_id = GetInt(dr, "child_map_view_id")
             exclude_from_details = GetBool(dr, "exclude_from_details")
+            deleted_at = GetString(dr, "deleted_at")
         End Sub
 
         ''' <summary>An ARGB colour stored signed or unsigned, as a signed 32-bit value.</summary>
