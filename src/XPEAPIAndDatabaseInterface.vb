@@ -40,25 +40,25 @@ Public Class XPEAPIAndDatabaseInterface
         Dim sErr As String = ""
         Dim lstMapViews = GetRecordList(Of MapViewData)(sErr)
         lstMapViewData = New List(Of MapViewData)
-        For Each md In If(lstMapViews, New List(Of BaseData))
+        For Each md In lstMapViews
             lstMapViewData.Add(md)
         Next
 
-        For Each rdr In If(GetRecordList(Of ReaderData)(sErr), New List(Of BaseData))
+        For Each rdr In GetRecordList(Of ReaderData)(sErr)
             htAllReaders(rdr.id) = rdr
         Next
-        For Each zone In If(GetRecordList(Of ZoneData)(sErr), New List(Of BaseData))
+        For Each zone In GetRecordList(Of ZoneData)(sErr)
             htAllZones(zone.id) = zone
         Next
 
-        For Each rl As ReaderLocationData In If(GetRecordList(Of ReaderLocationData)(sErr), New List(Of BaseData))
+        For Each rl As ReaderLocationData In GetRecordList(Of ReaderLocationData)(sErr)
             htReaderLocations(rl.reader_id) = rl
         Next
 
         ' The join means only last-zone rows whose user still exists are loaded. Change
         ' notifications use the same join.
         Dim lstUserLastZone = GetRecordList(Of UserLastZoneData)(sErr, "users_last_zone INNER JOIN users on users.id=users_last_zone.id")
-        For Each ulz As UserLastZoneData In If(lstUserLastZone, New List(Of BaseData))
+        For Each ulz As UserLastZoneData In lstUserLastZone
             UpdateUserZone(ulz)
         Next
 
@@ -252,7 +252,7 @@ Public Class XPEAPIAndDatabaseInterface
     ''' <summary>
     ''' The table comes from T's ParentTable attribute unless overridden. The override may be a
     ''' join, and the attribute's ORDER BY still applies. On the database path T needs a constructor
-    ''' taking a DataRow. Returns Nothing if the query throws, with the text in sErr.
+    ''' taking a DataRow. Returns an empty list if the query throws, with the text in sErr.
     ''' </summary>
     Public Function GetRecordList(Of T)(ByRef sErr As String, Optional sTableOverride As String = "") As List(Of BaseData)
         Dim t1 = GetType(T)
@@ -286,7 +286,7 @@ Public Class XPEAPIAndDatabaseInterface
                 lst = m_api.FindDataObjects(eType, "", 0, 0, sOrderBy, sErr)
             End If
         Catch ex As Exception
-            lst = Nothing
+            lst = New List(Of BaseData)
             sErr = GetExceptionText(ex, 25)
         End Try
 
