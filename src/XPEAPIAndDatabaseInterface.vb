@@ -370,8 +370,8 @@ Public Class XPEAPIAndDatabaseInterface
                 Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)"), UserLastZoneData)
                 UpdateUserZone(ulz)
             ElseIf (sList = "map_views") Then
-                Dim ulz = CType(GetRecordFromDB(Of MapViewData)(i), MapViewData)
-                If (ulz Is Nothing) Then Continue For
+                Dim mv = GetRecordFromDB(Of MapViewData)(i)
+                If (mv Is Nothing) Then Continue For
                 ' Insert adds only when the id is not listed yet, so a repeated notification
                 ' leaves one entry.
                 Dim bGotit As Boolean = False
@@ -382,7 +382,7 @@ Public Class XPEAPIAndDatabaseInterface
                     End If
                 Next
                 If (bGotit = False) Then
-                    lstMapViewData.Add(ulz)
+                    lstMapViewData.Add(mv)
                 End If
             End If
 
@@ -404,18 +404,18 @@ Public Class XPEAPIAndDatabaseInterface
                 UpdateUserZone(ulz)
             ElseIf (sList = "map_views") Then
                 Dim bGotit As Boolean = False
-                Dim ulz = CType(GetRecordFromDB(Of MapViewData)(i), MapViewData)
-                If (ulz Is Nothing) Then Continue For
+                Dim mv = GetRecordFromDB(Of MapViewData)(i)
+                If (mv Is Nothing) Then Continue For
                 ' Update replaces the entry in place, or adds it when it was never listed.
                 For n As Integer = 0 To lstMapViewData.Count - 1
                     If (lstMapViewData(n).id = i) Then
-                        lstMapViewData(n) = ulz
+                        lstMapViewData(n) = mv
                         bGotit = True
                         Exit For
                     End If
                 Next
                 If (bGotit = False) Then
-                    lstMapViewData.Add(ulz)
+                    lstMapViewData.Add(mv)
                 End If
             End If
         Next

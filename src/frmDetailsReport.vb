@@ -41,7 +41,7 @@ Public Class frmDetailsReport
 
 
     Private Sub AdvancedDataGridViewSearchToolBar1_Search(ByVal sender As Object, ByVal e As Zuby.ADGV.AdvancedDataGridViewSearchToolBarSearchEventArgs) Handles AdvancedDataGridViewSearchToolBar1.Search
-        Dim m_bWrap As Boolean = True
+        Dim bWrap As Boolean = True
         Dim startColumn As Integer = 0
         Dim startRow As Integer = 0
         If Not e.FromBegin AndAlso adgvDetails.CurrentCell IsNot Nothing Then
@@ -60,7 +60,7 @@ Public Class frmDetailsReport
         Dim cell As DataGridViewCell = adgvDetails.FindCell(e.ValueToSearch, If(e.ColumnToSearch IsNot Nothing, e.ColumnToSearch.Name, Nothing), startRow, startColumn, e.WholeWord, e.CaseSensitive)
 
         If cell Is Nothing Then
-            If m_bWrap Then
+            If bWrap Then
                 cell = adgvDetails.FindCell(e.ValueToSearch, If(e.ColumnToSearch IsNot Nothing, e.ColumnToSearch.Name, Nothing), 0, 0, e.WholeWord, e.CaseSensitive)
             End If
         End If
@@ -95,12 +95,12 @@ Public Class frmDetailsReport
     Private Sub LoadDataSet()
 
         ' Temp table with the raw data we load from the DB
-        Dim m_rawDetailsDataTable As DataTable = Nothing
+        Dim rawDetailsDataTable As DataTable = Nothing
 
         Dim sError As String = ""
         Try
-            m_rawDetailsDataTable = m_db.GetDataTableBySQL(m_sQuery, Nothing, Nothing, sError)
-            m_rawDetailsDataTable.TableName = "Details"
+            rawDetailsDataTable = m_db.GetDataTableBySQL(m_sQuery, Nothing, Nothing, sError)
+            rawDetailsDataTable.TableName = "Details"
         Catch ex As Exception
             MessageBox.Show(ex.Message + vbNewLine + sError)
             Me.Close()
@@ -108,19 +108,19 @@ Public Class frmDetailsReport
         End Try
 
         ' Correct the incorrect time data
-        If m_rawDetailsDataTable.Columns.Contains("Timestamp") Then
-            m_rawDetailsDataTable.Columns("Timestamp").ColumnName = "Timestamp_Old"
+        If rawDetailsDataTable.Columns.Contains("Timestamp") Then
+            rawDetailsDataTable.Columns("Timestamp").ColumnName = "Timestamp_Old"
             Dim dateColumn As DataColumn = New DataColumn("Timestamp")
             dateColumn.DataType = GetType(DateTime)
-            m_rawDetailsDataTable.Columns.Add(dateColumn)
-            For Each row As DataRow In m_rawDetailsDataTable.Rows
+            rawDetailsDataTable.Columns.Add(dateColumn)
+            For Each row As DataRow In rawDetailsDataTable.Rows
                 row("Timestamp") = row("Timestamp_Old")
             Next
-            m_rawDetailsDataTable.Columns.Remove("Timestamp_Old")
+            rawDetailsDataTable.Columns.Remove("Timestamp_Old")
         End If
 
         _dataSet.Tables.Clear()
-        _dataSet.Tables.Add(m_rawDetailsDataTable)
+        _dataSet.Tables.Add(rawDetailsDataTable)
 
         bindingSource_main.DataSource = Nothing
         bindingSource_main.DataSource = _dataSet

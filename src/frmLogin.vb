@@ -45,10 +45,10 @@ Public Class frmLogin
     End Function
 
     Private Sub OpenMapsClient(login As LoginResult)
-        Using mapView As New frmMusterDashboard(m_RalvariaSync, login.login_id)
+        Using dashboard As New frmMusterDashboard(m_RalvariaSync, login.login_id)
             Hide()
             ' An OK result from the dashboard brings the login form back; any other result closes it.
-            If mapView.ShowDialog() = DialogResult.OK Then
+            If dashboard.ShowDialog() = DialogResult.OK Then
                 MyBase.Show()
                 Return
             End If
@@ -77,7 +77,7 @@ Public Class frmLogin
     End Sub
 
     ' Certificate validation for the server connection
-    Private Function belIgnoreSSL(sender As Object, cert As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Net.Security.SslPolicyErrors) As Boolean
+    Private Function ValidateServerCertificate(sender As Object, cert As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Net.Security.SslPolicyErrors) As Boolean
         Return sslPolicyErrors = Net.Security.SslPolicyErrors.None
     End Function
 
@@ -173,9 +173,9 @@ Public Class frmLogin
         Dim BaseUrl As String = m_RalvariaSync.GetServerSync().BuildBaseURL()
 
         Dim ClientOptions As New RestClientOptions(BaseUrl)
-        ' Certificates are checked by belIgnoreSSL, which accepts only those with no policy
+        ' Certificates are checked by ValidateServerCertificate, which accepts only those with no policy
         ' errors.
-        ClientOptions.RemoteCertificateValidationCallback = AddressOf belIgnoreSSL
+        ClientOptions.RemoteCertificateValidationCallback = AddressOf ValidateServerCertificate
         Using Client As New RestClient(ClientOptions, Nothing, Nothing, False)
 
             ' No serializer options, so property names keep their case, e.g.

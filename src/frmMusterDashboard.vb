@@ -30,7 +30,7 @@ Public Class frmMusterDashboard
         m_RalvariaSync = sync
     End Sub
 
-    Private Sub frmMainMapsClient_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmMusterDashboard_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' Upgrade copies user settings from an earlier assembly version. A fresh version starts
         ' with the flag False, so this runs once per new install.
@@ -109,7 +109,7 @@ Public Class frmMusterDashboard
 
     End Sub
 
-    Private Sub frmMapsClient_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frmMusterDashboard_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' When maximized or minimized, RestoreBounds gives the normal-state bounds. Saving Size
         ' there would store the maximized size.
         If Me.WindowState = FormWindowState.Normal Then
@@ -671,13 +671,13 @@ Public Class frmMusterDashboard
     Private Function GetContentFromPersistString(ByVal persistString As String) As WeifenLuo.WinFormsUI.Docking.IDockContent
         Dim frm As WeifenLuo.WinFormsUI.Docking.DockContent = Nothing
         If persistString.Contains(GetType(frmMusterMapView).Name) Then
-            Dim lMapViewID As Integer = -1
-            If Integer.TryParse(persistString.Substring(persistString.LastIndexOf(",") + 1), lMapViewID) = False Then
-                lMapViewID = -1
+            Dim iMapViewID As Integer = -1
+            If Integer.TryParse(persistString.Substring(persistString.LastIndexOf(",") + 1), iMapViewID) = False Then
+                iMapViewID = -1
                 frm = Nothing
-            ElseIf AllowedToOpenMapView(lMapViewID) Then
+            ElseIf AllowedToOpenMapView(iMapViewID) Then
                 For Each mapView In sharedAPI.lstMapViewData
-                    If mapView.id = lMapViewID Then
+                    If mapView.id = iMapViewID Then
                         frm = New frmMusterMapView(sharedAPI, mapView)
                         AddMapsViewForm(frm)
                         Exit For
@@ -685,13 +685,13 @@ Public Class frmMusterDashboard
                 Next
             End If
         ElseIf persistString.Contains(GetType(frmMusterMapDataView).Name) Then
-            Dim lMapViewID As Integer = -1
-            If Integer.TryParse(persistString.Substring(persistString.LastIndexOf(",") + 1), lMapViewID) = False Then
-                lMapViewID = -1
+            Dim iMapViewID As Integer = -1
+            If Integer.TryParse(persistString.Substring(persistString.LastIndexOf(",") + 1), iMapViewID) = False Then
+                iMapViewID = -1
                 frm = Nothing
-            ElseIf AllowedToOpenMapView(lMapViewID) Then
+            ElseIf AllowedToOpenMapView(iMapViewID) Then
                 For Each mapView In sharedAPI.lstMapViewData
-                    If mapView.id = lMapViewID Then
+                    If mapView.id = iMapViewID Then
                         frm = New frmMusterMapDataView(sharedAPI, mapView)
                         AddDataViewForm(frm)
                         Exit For
@@ -702,7 +702,7 @@ Public Class frmMusterDashboard
             ' Detail report persist strings hold "type,recordType,recordId,mapViewId", e.g.
             ' "...frmDetailsReport,0,5,3". Missing fields keep the defaults below, so a string
             ' without a map view id is always rejected.
-            Dim lMapViewID As Integer = -1
+            Dim iMapViewID As Integer = -1
             Dim iRecordType As Integer = MapViewObjectData.RecordType.Zone
             Dim iRecordID As Integer = -1
 
@@ -719,20 +719,20 @@ Public Class frmMusterDashboard
                 End If
             End If
             If arrValues.Length > 3 Then
-                If Integer.TryParse(arrValues(3), lMapViewID) = False Then
-                    lMapViewID = -1
+                If Integer.TryParse(arrValues(3), iMapViewID) = False Then
+                    iMapViewID = -1
                 End If
             End If
             ' A negative record id is accepted only when the record type is not above zero.
             ' BuildDetailArguments treats a Zone id of 0 or less as "All Zones".
             If (iRecordID < 0) AndAlso (iRecordType > 0) Then
                 frm = Nothing
-            ElseIf (iRecordType < 0) OrElse (lMapViewID < 0) Then
+            ElseIf (iRecordType < 0) OrElse (iMapViewID < 0) Then
                 frm = Nothing
             Else
-                If AllowedToOpenMapView(lMapViewID) Then
+                If AllowedToOpenMapView(iMapViewID) Then
                     Dim args As DetailReportArguments = Nothing
-                    BuildDetailArguments(iRecordType, iRecordID, lMapViewID, args)
+                    BuildDetailArguments(iRecordType, iRecordID, iMapViewID, args)
 
                     ' These forms are created but not shown here, because DockPanel docks the
                     ' returned content itself.
@@ -813,7 +813,7 @@ Public Class frmMusterDashboard
     ''' </summary>
     Private Function BuildUsersSelectArgument(sTimestampField As String, bIncludeZone As Boolean) As String
 
-        Dim sSelectTimeSetampSQL = sTimestampHelper(sTimestampField, "[Timestamp]")
+        Dim sSelectTimestampSQL = sTimestampHelper(sTimestampField, "[Timestamp]")
         Dim sUdfSQL = BuildUDFsHelper()
         Dim sSelectSQL As String = "SELECT "
         If UserAllowedToSeeColumn("[Employee No]") Then
@@ -843,12 +843,12 @@ Public Class frmMusterDashboard
                 sSelectSQL &= "zones.name as [Zone],"
             End If
         End If
-        sSelectSQL &= sSelectTimeSetampSQL
+        sSelectSQL &= sSelectTimestampSQL
         Return sSelectSQL
 
     End Function
 
-    Private Function GetSummaryRecord(iSummaryID As String) As MapViewSummaryData
+    Private Function GetSummaryRecord(iSummaryID As Integer) As MapViewSummaryData
         Dim sSQL = "SELECT * from map_view_summaries where id=" & iSummaryID
         Dim dt As DataTable = m_db.GetDataTableBySQL(sSQL)
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then

@@ -6,8 +6,8 @@ Public Class frmMusterMapDataView
     Private m_bLoading As Boolean = True
     Private m_mapView As MapViewData = Nothing
     Private m_sharedAPI As XPEAPIAndDatabaseInterface = Nothing
-    Private m_htSelecteMapViewObjects As New Hashtable
-    Private m_htSelecteMapViewSummaries As New Hashtable
+    Private m_htSelectedMapViewObjects As New Hashtable
+    Private m_htSelectedMapViewSummaries As New Hashtable
     Private m_htAllMusterActivities As New Hashtable
     Private m_htUserOccupancy As New Hashtable
 
@@ -82,7 +82,7 @@ Public Class frmMusterMapDataView
 
     End Sub
 
-    Private Sub frmMapViewsDataView_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmMusterMapDataView_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Details load before the timer starts, so the finish panel's visibility is set before the
         ' button is enabled or disabled.
         LoadAllDetails()
@@ -126,11 +126,11 @@ Public Class frmMusterMapDataView
         ' table is kept.
         If mapViewSummaries Is Nothing Then Exit Sub
 
-        m_htSelecteMapViewSummaries.Clear()
+        m_htSelectedMapViewSummaries.Clear()
         olvSummaries.UpdateObjects(mapViewSummaries)
 
         For Each mv In mapViewSummaries
-            m_htSelecteMapViewSummaries(mv.id) = mv
+            m_htSelectedMapViewSummaries(mv.id) = mv
         Next
 
     End Sub
@@ -144,7 +144,7 @@ Public Class frmMusterMapDataView
             End If
 
 
-            m_htSelecteMapViewObjects.Clear()
+            m_htSelectedMapViewObjects.Clear()
             olvMusterReaders.ClearObjects()
             olvZones.ClearObjects()
             Dim sError As String = ""
@@ -156,7 +156,7 @@ Public Class frmMusterMapDataView
                     ' Excluded objects are not tracked at all. Doors are tracked so their record
                     ' stays cached, but they get no row.
                     If mvo.exclude_from_details Then Continue For
-                    m_htSelecteMapViewObjects(mvo.id) = mvo
+                    m_htSelectedMapViewObjects(mvo.id) = mvo
                     If mvo.record_type = MapViewObjectData.RecordType.Door Then Continue For
                     If mvo.record_type = MapViewObjectData.RecordType.Reader Then
                         mvo.RecordData = m_sharedAPI.GetCachedReader(mvo.record_id) 'This will get a reader or a door.
@@ -277,7 +277,7 @@ Public Class frmMusterMapDataView
                 Dim mvo As MapViewObjectData = m_sharedAPI.GetRecordFromDB(Of MapViewObjectData)(i, "")
                 ' Objects that belong to other map views are ignored.
                 If mvo.map_view_id = m_mapView.id Then
-                    m_htSelecteMapViewObjects(i) = mvo
+                    m_htSelectedMapViewObjects(i) = mvo
                     If mvo.record_type = MapViewObjectData.RecordType.Zone Then
                     ElseIf mvo.record_type = MapViewObjectData.RecordType.Reader Then
                     End If
@@ -286,19 +286,19 @@ Public Class frmMusterMapDataView
             For Each i In lstupdated
                 Dim mvo As MapViewObjectData = m_sharedAPI.GetRecordFromDB(Of MapViewObjectData)(i, "")
                 If mvo.map_view_id = m_mapView.id Then
-                    m_htSelecteMapViewObjects(i) = mvo
+                    m_htSelectedMapViewObjects(i) = mvo
                 End If
             Next
             For Each i In lstRemoved
-                If m_htSelecteMapViewObjects.ContainsKey(i) Then
-                    m_htSelecteMapViewObjects.Remove(i)
+                If m_htSelectedMapViewObjects.ContainsKey(i) Then
+                    m_htSelectedMapViewObjects.Remove(i)
                 End If
             Next
         ElseIf sList = "map_view_summaries" Then
             For Each i In lstInserted
                 Dim mvs As MapViewSummaryData = m_sharedAPI.GetRecordFromDB(Of MapViewSummaryData)(i, "")
                 If mvs.map_view_id = m_mapView.id Then
-                    m_htSelecteMapViewSummaries(i) = mvs
+                    m_htSelectedMapViewSummaries(i) = mvs
                     ' A summary is shown or updated only when its result query succeeds.
                     If m_sharedAPI.GetMapViewSummaryResult(mvs, sError) Then
                         olvSummaries.AddObject(mvs)
@@ -308,15 +308,15 @@ Public Class frmMusterMapDataView
             For Each i In lstupdated
                 Dim mvs As MapViewSummaryData = m_sharedAPI.GetRecordFromDB(Of MapViewSummaryData)(i, "")
                 If mvs.map_view_id = m_mapView.id Then
-                    m_htSelecteMapViewSummaries(i) = mvs
+                    m_htSelectedMapViewSummaries(i) = mvs
                     If m_sharedAPI.GetMapViewSummaryResult(mvs, sError) Then
                         UpdateMapViewSummary(mvs)
                     End If
                 End If
             Next
             For Each i In lstRemoved
-                If m_htSelecteMapViewSummaries.ContainsKey(i) Then
-                    m_htSelecteMapViewSummaries.Remove(i)
+                If m_htSelectedMapViewSummaries.ContainsKey(i) Then
+                    m_htSelectedMapViewSummaries.Remove(i)
                 End If
                 RemoveMapViewSummary(i)
             Next
@@ -337,12 +337,12 @@ Public Class frmMusterMapDataView
         End If
         ' Cached reader, door and zone records are refetched after every list change, including
         ' doors that have no row.
-        For Each ep As MapViewObjectData In m_htSelecteMapViewObjects.Values
-            If ep Is Nothing Then Continue For
-            If ep.record_type = MapViewObjectData.RecordType.Reader OrElse ep.record_type = MapViewObjectData.RecordType.Door Then
-                ep.RecordData = m_sharedAPI.GetCachedReader(ep.record_id)
-            ElseIf ep.record_type = MapViewObjectData.RecordType.Zone Then
-                ep.RecordData = m_sharedAPI.GetCachedZone(ep.record_id)
+        For Each mvo As MapViewObjectData In m_htSelectedMapViewObjects.Values
+            If mvo Is Nothing Then Continue For
+            If mvo.record_type = MapViewObjectData.RecordType.Reader OrElse mvo.record_type = MapViewObjectData.RecordType.Door Then
+                mvo.RecordData = m_sharedAPI.GetCachedReader(mvo.record_id)
+            ElseIf mvo.record_type = MapViewObjectData.RecordType.Zone Then
+                mvo.RecordData = m_sharedAPI.GetCachedZone(mvo.record_id)
             End If
         Next
 
@@ -419,9 +419,9 @@ Public Class frmMusterMapDataView
         If m_musterStartTime.HasValue Then
             ' The start time is subtracted from the current UTC time, so the elapsed value is only
             ' right when activity timestamps are in UTC.
-            Dim dtLocalNow As Date = Now.ToUniversalTime()
+            Dim dtUtcNow As Date = Now.ToUniversalTime()
 
-            Dim tspn As TimeSpan = (dtLocalNow - m_musterStartTime)
+            Dim tspn As TimeSpan = (dtUtcNow - m_musterStartTime)
             ' Below a day, "hh" shows only 0-23 hours, so longer spans switch to a format with
             ' days; for example 1 day, 3 h, 5 min and 2 s shows as "01 days 03:05:02".
             If tspn.TotalHours >= 24 Then
@@ -611,7 +611,7 @@ Public Class frmMusterMapDataView
 
     End Sub
 
-    Private Sub frmMapViewsDataView_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub frmMusterMapDataView_Resize(sender As Object, e As EventArgs) Handles Me.Resize
     End Sub
 
     Private Sub ResizeRowsToFit()

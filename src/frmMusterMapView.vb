@@ -30,7 +30,7 @@ Public Class frmMusterMapView
     Private m_sharedAPI As XPEAPIAndDatabaseInterface
 
     ' Map view for the current data objects used in the view
-    Private m_htSelecteMapViewObjects As New Hashtable
+    Private m_htSelectedMapViewObjects As New Hashtable
 
     Public Function GetMapViewID() As Integer
         Return m_mapView.id
@@ -49,7 +49,7 @@ Public Class frmMusterMapView
     End Sub
 
     'event handlers
-    Private Sub frmMapViewsClient_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmMusterMapView_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         InitializeForm()
         RunMusterTimer()
         m_bLoading = False
@@ -153,7 +153,7 @@ Public Class frmMusterMapView
 
             ' Cleared first so objects from a previously loaded view do not linger if this view
             ' has none.
-            m_htSelecteMapViewObjects.Clear()
+            m_htSelectedMapViewObjects.Clear()
             m_sharedAPI.GetMusterActivities(m_mapView.muster_site_id, sUpdate)
 
             Dim lstMapViewObjects As List(Of MapViewObjectData) = m_sharedAPI.GetMapViewObjects(mmd.id)
@@ -162,7 +162,7 @@ Public Class frmMusterMapView
 
                 For Each mvo In lstMapViewObjects
                     ' Keyed by the object's id, so a duplicate id keeps the last object read.
-                    m_htSelecteMapViewObjects.Item(mvo.id) = mvo
+                    m_htSelectedMapViewObjects.Item(mvo.id) = mvo
                 Next
 
                 LoadMapPicture(md, lstMapViewObjects)
@@ -245,7 +245,7 @@ Public Class frmMusterMapView
             m_MapInfo.lstMapZoneRect.Clear()
             m_MapInfo.lstMapPointNames.Clear()
 
-            For Each objInfo In m_htSelecteMapViewObjects.Values
+            For Each objInfo In m_htSelectedMapViewObjects.Values
                 Dim mvo As MapViewObjectData = objInfo
                 If Not IsNothing(mvo) Then
 
@@ -334,21 +334,21 @@ Public Class frmMusterMapView
                 For Each mvoInsertedID In lstInserted
                     Dim mvo As MapViewObjectData = m_sharedAPI.GetRecordFromDB(Of MapViewObjectData)(mvoInsertedID, "")
                     If mvo.map_view_id = m_mapView.id AndAlso mvo.deleted_at = "" Then
-                        m_htSelecteMapViewObjects.Item(mvoInsertedID) = mvo
+                        m_htSelectedMapViewObjects.Item(mvoInsertedID) = mvo
                     End If
                 Next
                 For Each mvoUpdateID In lstupdated
                     Dim mvo As MapViewObjectData = m_sharedAPI.GetRecordFromDB(Of MapViewObjectData)(mvoUpdateID, "")
                     If mvo.map_view_id = m_mapView.id Then
-                        m_htSelecteMapViewObjects.Item(mvoUpdateID) = mvo
+                        m_htSelectedMapViewObjects.Item(mvoUpdateID) = mvo
                     End If
                     ' A soft-deleted object leaves the map, as GetMapViewObjects leaves it out.
-                    If mvo.deleted_at <> "" Then m_htSelecteMapViewObjects.Remove(mvoUpdateID)
+                    If mvo.deleted_at <> "" Then m_htSelectedMapViewObjects.Remove(mvoUpdateID)
                 Next
 
                 For Each mvoRemoveID In lstRemoved
-                    If m_htSelecteMapViewObjects.ContainsKey(mvoRemoveID) Then
-                        m_htSelecteMapViewObjects.Remove(mvoRemoveID)
+                    If m_htSelectedMapViewObjects.ContainsKey(mvoRemoveID) Then
+                        m_htSelectedMapViewObjects.Remove(mvoRemoveID)
                     End If
                 Next
             ElseIf sList = "map_views" Then
@@ -367,7 +367,7 @@ Public Class frmMusterMapView
                     End If
                 Next
             ElseIf sList = "zones" Then
-                For Each mvoObject As MapViewObjectData In m_htSelecteMapViewObjects.Values
+                For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
                     If mvoObject.record_type = 0 Then
                         For Each zoneID In lstInserted.Concat(lstupdated)
                             ' Get the current zone
@@ -381,7 +381,7 @@ Public Class frmMusterMapView
                     End If
                 Next
             ElseIf sList = "users_last_zone" Then
-                For Each mvoObject As MapViewObjectData In m_htSelecteMapViewObjects.Values
+                For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
                     If mvoObject.record_type = 0 OrElse mvoObject.record_type = 1 Then
                         For Each userlastzoneID In lstupdated.Concat(lstInserted)
                             Dim ulzd = m_sharedAPI.GetRecordFromDB(Of UserLastZoneData)(userlastzoneID, "")
@@ -413,7 +413,7 @@ Public Class frmMusterMapView
                     End If
                 Next
             ElseIf sList = "muster_activities" Then
-                For Each mvoObject As MapViewObjectData In m_htSelecteMapViewObjects.Values
+                For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
                     For Each muster_activityID In lstInserted
                         Dim musterData = m_sharedAPI.GetRecordFromDB(Of MusterActivityData)(muster_activityID, "")
                         If Not IsNothing(musterData) Then
@@ -434,7 +434,7 @@ Public Class frmMusterMapView
                     Next
                 Next
             ElseIf sList = "reader_locations" Then
-                For Each mvoObject As MapViewObjectData In m_htSelecteMapViewObjects.Values
+                For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
                     If mvoObject.record_type = 3 AndAlso Not mvoObject.fixed_location Then
                         For Each reader_locationID In lstInserted.Concat(lstupdated)
                             Dim readerlocData As ReaderLocationData = m_sharedAPI.htReaderLocations.Item(reader_locationID)
@@ -454,7 +454,7 @@ Public Class frmMusterMapView
             If lstTablesForcingUpdates.Contains(sList) Then
                 m_bRedrawList = True
                 ' Recache the muster object data so that it is as up to date as possible
-                For Each mvoObject As MapViewObjectData In m_htSelecteMapViewObjects.Values
+                For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
                     If Not IsNothing(mvoObject) Then
                         If mvoObject.record_type = 1 OrElse mvoObject.record_type = 3 Then
                             mvoObject.RecordData = m_sharedAPI.GetCachedReader(mvoObject.record_id)
@@ -589,7 +589,7 @@ Public Class frmMusterMapView
     ''' <summary>
     ''' Each resize after load refits the whole map to the panel.
     ''' </summary>
-    Private Sub frmMapsViewClient_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub frmMusterMapView_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         If Not m_bLoading AndAlso Not IsNothing(m_MapInfo) Then
             m_MapInfo.MaximizeMapInPanel(TrackBarZoom, pbMapImage, pnlMap)
         End If

@@ -57,7 +57,7 @@ Public Class MapViewTests
         Dim iPanelWidth = pnl.Width
         m_dash.Size = New Size(m_dash.Width - 300, m_dash.Height - 200)
         Assert.True(Pump(Function() pnl.Width < iPanelWidth))
-        CallPrivate(mv, "frmMapsViewClient_Resize", mv, EventArgs.Empty)
+        CallPrivate(mv, "frmMusterMapView_Resize", mv, EventArgs.Empty)
         Assert.True(track.Value < iFit)
         m_dash.Close()
     End Sub
