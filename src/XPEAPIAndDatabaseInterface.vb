@@ -224,7 +224,7 @@ Public Class XPEAPIAndDatabaseInterface
 
         End If
         For Each mo In lst
-            If (mo.record_type = 1) Then
+            If (mo.record_type = MapViewObjectData.RecordType.Door) Then
                 ' reader
                 mo.RecordData = CType(htAllReaders(mo.record_id), BaseData)
                 If (mo.RecordData Is Nothing) Then
@@ -234,10 +234,10 @@ Public Class XPEAPIAndDatabaseInterface
                         Continue For
                     End If
                 End If
-            ElseIf (mo.record_type = 3) Then
+            ElseIf (mo.record_type = MapViewObjectData.RecordType.MusterReader) Then
                 ' muster point
                 mo.RecordData = CType(htAllReaders(mo.record_id), BaseData)
-            ElseIf (mo.record_type = 0) Then
+            ElseIf (mo.record_type = MapViewObjectData.RecordType.Zone) Then
                 ' zone
                 mo.RecordData = CType(htAllZones(mo.record_id), BaseData)
             Else

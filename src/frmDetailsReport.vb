@@ -244,7 +244,7 @@ Public Class frmDetailsReport
             Dim bRefresh As Boolean = False
 
             ' Detail Report
-            If Me.m_RecordType = MapViewObjectData.RecordType.rtZone Then
+            If Me.m_RecordType = MapViewObjectData.RecordType.Zone Then
 
                 If sList = "zones" Then
 
@@ -292,7 +292,7 @@ Public Class frmDetailsReport
 
                 End If
 
-            ElseIf Me.m_RecordType = MapViewObjectData.RecordType.rtUser Then
+            ElseIf Me.m_RecordType = MapViewObjectData.RecordType.User Then
 
 
                 If sList = "muster_activities" Then
@@ -303,7 +303,7 @@ Public Class frmDetailsReport
 
                 End If
 
-            ElseIf Me.m_RecordType = MapViewObjectData.RecordType.rtWaypoint Then
+            ElseIf Me.m_RecordType = MapViewObjectData.RecordType.Summary Then
 
 
                 Select Case sList

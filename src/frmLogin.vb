@@ -106,10 +106,10 @@ Public Class frmLogin
 
             m_RalvariaSync = New cDatabaseSync(g_sApplicationVersion, db, settings, False)
             Dim connectionType = db.ConnectionType
-            m_RalvariaSync.Initialize(sMsg, DB_TYPES.eSQLite)
+            m_RalvariaSync.Initialize(sMsg, DB_TYPES.SQLite)
             m_db = m_RalvariaSync.GetDatabase(sMsg)
             m_settings = m_RalvariaSync.GetSettings(sMsg)
-            If m_db IsNot Nothing AndAlso m_db.GetDBType() = DB_TYPES.eSQLite Then
+            If m_db IsNot Nothing AndAlso m_db.GetDBType() = DB_TYPES.SQLite Then
 
                 ' --- SQLite: indexes ---
                 m_db.ExecuteNonQuery("CREATE INDEX IF NOT EXISTS idx_map_view_objects_composite ON map_view_objects(record_type, record_id, map_view_id);", "", Nothing, Nothing)

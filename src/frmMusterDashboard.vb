@@ -752,12 +752,12 @@ Public Class frmMusterDashboard
     End Sub
     Private Function sTimestampHelper(sFieldNameIn As String, Optional sAlias As String = "[Timestamp]") As String
         Dim sRet As String = ""
-        If m_db.GetDBType = DB_TYPES.MSSQL Then
+        If m_db.GetDBType = DB_TYPES.SQLServer Then
             ' Stored timestamps are read as UTC. SQL Server shifts them by its own current offset,
             ' which is applied to every row whatever the row's date. SQLite's 'localtime' uses the
             ' host's zone rules. Other database types get an empty string.
             sRet = "CONVERT(datetime,SWITCHOFFSET(CONVERT(datetimeoffset, " & sFieldNameIn & "), DATENAME(TzOffset, SYSDATETIMEOFFSET()))) as " & sAlias
-        ElseIf m_db.GetDBType = DB_TYPES.SQLITE Then
+        ElseIf m_db.GetDBType = DB_TYPES.SQLite Then
             sRet = " DATETIME(" & sFieldNameIn & ", 'localtime') as " & sAlias
         Else
 
@@ -773,13 +773,13 @@ Public Class frmMusterDashboard
                 ' UDF column permissions are keyed by the UDF id as text, e.g. "4", not by the UDF
                 ' name.
                 If UserAllowedToSeeColumn(NullToString(dr.Item("id"))) Then
-                    If m_db.GetDBType = DB_TYPES.MSSQL Then 'db_sqlserver
+                    If m_db.GetDBType = DB_TYPES.SQLServer Then 'db_sqlserver
                         sSelectUDFsCls.Append("(SELECT TOP 1 [VALUE] from users_udfs where users_udfs.user_id=users.id AND users_udfs.udf_id=")
                     Else
                         sSelectUDFsCls.Append("(SELECT [VALUE] from users_udfs where users_udfs.user_id=users.id AND  users_udfs.udf_id=")
                     End If
                     sSelectUDFsCls.Append(NullToInteger(dr.Item("id")))
-                    If m_db.GetDBType = DB_TYPES.MSSQL Then 'db_sqlserver
+                    If m_db.GetDBType = DB_TYPES.SQLServer Then 'db_sqlserver
                         sSelectUDFsCls.Append(") AS [")
                     Else
                         sSelectUDFsCls.Append(" LIMIT 1) AS [")
@@ -826,7 +826,7 @@ Public Class frmMusterDashboard
             sSelectSQL &= "users.first_name as [First Name],"
         End If
         If UserAllowedToSeeColumn("[Badge No]") Then
-            If m_db.GetDBType = DB_TYPES.MSSQL Then
+            If m_db.GetDBType = DB_TYPES.SQLServer Then
                 ' Picks one badge per user, preferring rows ordered first by invalid and then the
                 ' highest id.
                 sSelectSQL &= "(SELECT TOP 1 badge_no from badges WHERE badges.user_id=users.id ORDER BY invalid ASC, id DESC) as [Badge No],"

@@ -158,7 +158,7 @@ Public Class frmMusterMapDataView
                     If mvo.exclude_from_details Then Continue For
                     m_htSelectedMapViewObjects(mvo.id) = mvo
                     If mvo.record_type = MapViewObjectData.RecordType.Door Then Continue For
-                    If mvo.record_type = MapViewObjectData.RecordType.Reader Then
+                    If mvo.record_type = MapViewObjectData.RecordType.MusterReader Then
                         mvo.RecordData = m_sharedAPI.GetCachedReader(mvo.record_id) 'This will get a reader or a door.
                         If mvo.RecordData IsNot Nothing Then
                             Dim rdr As ReaderData = mvo.RecordData
@@ -279,7 +279,7 @@ Public Class frmMusterMapDataView
                 If mvo.map_view_id = m_mapView.id Then
                     m_htSelectedMapViewObjects(i) = mvo
                     If mvo.record_type = MapViewObjectData.RecordType.Zone Then
-                    ElseIf mvo.record_type = MapViewObjectData.RecordType.Reader Then
+                    ElseIf mvo.record_type = MapViewObjectData.RecordType.MusterReader Then
                     End If
                 End If
             Next
@@ -339,7 +339,7 @@ Public Class frmMusterMapDataView
         ' doors that have no row.
         For Each mvo As MapViewObjectData In m_htSelectedMapViewObjects.Values
             If mvo Is Nothing Then Continue For
-            If mvo.record_type = MapViewObjectData.RecordType.Reader OrElse mvo.record_type = MapViewObjectData.RecordType.Door Then
+            If mvo.record_type = MapViewObjectData.RecordType.MusterReader OrElse mvo.record_type = MapViewObjectData.RecordType.Door Then
                 mvo.RecordData = m_sharedAPI.GetCachedReader(mvo.record_id)
             ElseIf mvo.record_type = MapViewObjectData.RecordType.Zone Then
                 mvo.RecordData = m_sharedAPI.GetCachedZone(mvo.record_id)
@@ -644,10 +644,10 @@ Public Class frmMusterMapDataView
         If item Is Nothing Then Return
         If TypeOf (item) Is MapViewSummaryData Then
             If item Is Nothing OrElse item Is Nothing Then Return
-            RaiseEvent ShowRecordDetails(99, item.id, m_mapView)
+            RaiseEvent ShowRecordDetails(MapViewObjectData.RecordType.Summary, item.id, m_mapView)
         ElseIf TypeOf (item) Is MusterReaderDisplayObject Then
             If item IsNot Nothing AndAlso item.reader IsNot Nothing Then
-                RaiseEvent ShowRecordDetails(MapViewObjectData.RecordType.Reader, item.reader.id, m_mapView)
+                RaiseEvent ShowRecordDetails(MapViewObjectData.RecordType.MusterReader, item.reader.id, m_mapView)
             End If
         ElseIf TypeOf (item) Is ZoneDisplayObject Then
             If item IsNot Nothing AndAlso item.zone IsNot Nothing Then

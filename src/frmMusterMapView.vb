@@ -253,7 +253,7 @@ Public Class frmMusterMapView
                     Dim iNumOccupants As Integer = 0
 
                     ' Type 0 objects carry ZoneData as their record.
-                    If mvo.record_type = 0 Then
+                    If mvo.record_type = MapViewObjectData.RecordType.Zone Then
                         Dim zd As ZoneData = mvo.RecordData
                         If Not IsNothing(zd) Then
                             iNumOccupants = (m_sharedAPI.GetZoneOccupancyCount(zd.id))
@@ -268,7 +268,7 @@ Public Class frmMusterMapView
                         mzr.iZOrder = mvo.z_order
 
                         m_MapInfo.lstMapZoneRect.Add(mzr)
-                    ElseIf mvo.record_type = MapViewObjectData.RecordType.Bluetooth Then
+                    ElseIf mvo.record_type = MapViewObjectData.RecordType.MusterReader Then
 
                         ' Update the location of the fixed receiver
                         If Not mvo.fixed_location Then
@@ -295,7 +295,7 @@ Public Class frmMusterMapView
 
                         m_MapInfo.lstMapZoneRect.Add(mzr)
 
-                    ElseIf mvo.record_type = MapViewObjectData.RecordType.Duress Then
+                    ElseIf mvo.record_type = MapViewObjectData.RecordType.Door Then
                         ' Update the location of the fixed button
                         If Not mvo.fixed_location Then
                             Dim reader_location As ReaderLocationData = m_sharedAPI.htReaderLocations.Item(mvo.record_id)
@@ -368,7 +368,7 @@ Public Class frmMusterMapView
                 Next
             ElseIf sList = "zones" Then
                 For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
-                    If mvoObject.record_type = 0 Then
+                    If mvoObject.record_type = MapViewObjectData.RecordType.Zone Then
                         For Each zoneID In lstInserted.Concat(lstupdated)
                             ' Get the current zone
                             Dim zd = m_sharedAPI.GetCachedZone(zoneID)
@@ -382,11 +382,11 @@ Public Class frmMusterMapView
                 Next
             ElseIf sList = "users_last_zone" Then
                 For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
-                    If mvoObject.record_type = 0 OrElse mvoObject.record_type = 1 Then
+                    If mvoObject.record_type = MapViewObjectData.RecordType.Zone OrElse mvoObject.record_type = MapViewObjectData.RecordType.Door Then
                         For Each userlastzoneID In lstupdated.Concat(lstInserted)
                             Dim ulzd = m_sharedAPI.GetRecordFromDB(Of UserLastZoneData)(userlastzoneID, "")
                             If Not IsNothing(ulzd) Then
-                                If mvoObject.record_type = 0 Then
+                                If mvoObject.record_type = MapViewObjectData.RecordType.Zone Then
                                     Dim zd = m_sharedAPI.GetRecordFromDB(Of ZoneData)(mvoObject.record_id, "")
                                     Dim iParentID As Integer = -1
                                     If Not IsNothing(zd) Then iParentID = zd.parent_zone_id
@@ -399,7 +399,7 @@ Public Class frmMusterMapView
                                         End If
                                         Exit For
                                     End If
-                                ElseIf mvoObject.record_type = 1 Then
+                                ElseIf mvoObject.record_type = MapViewObjectData.RecordType.Door Then
                                     If mvoObject.record_id = ulzd.last_seen_reader_id Then
                                         If Not m_lstMVOChanged.Contains(mvoObject) Then
 
@@ -419,10 +419,10 @@ Public Class frmMusterMapView
                         If Not IsNothing(musterData) Then
                             ' Reader objects (types 1 and 3) match on the scan's reader; zone
                             ' objects match on either the start or the end zone of the move.
-                            If (mvoObject.record_type = 3 AndAlso musterData.reader_id = mvoObject.record_id) OrElse
-                                (mvoObject.record_type = 1 AndAlso musterData.reader_id = mvoObject.record_id) OrElse
-                                (mvoObject.record_type = 0 AndAlso musterData.zone_end_id = mvoObject.record_id) OrElse
-                                    (mvoObject.record_type = 0 AndAlso musterData.zone_start_id = mvoObject.record_id) Then
+                            If (mvoObject.record_type = MapViewObjectData.RecordType.MusterReader AndAlso musterData.reader_id = mvoObject.record_id) OrElse
+                                (mvoObject.record_type = MapViewObjectData.RecordType.Door AndAlso musterData.reader_id = mvoObject.record_id) OrElse
+                                (mvoObject.record_type = MapViewObjectData.RecordType.Zone AndAlso musterData.zone_end_id = mvoObject.record_id) OrElse
+                                    (mvoObject.record_type = MapViewObjectData.RecordType.Zone AndAlso musterData.zone_start_id = mvoObject.record_id) Then
 
                                 If Not m_lstMVOChanged.Contains(mvoObject) Then
                                     m_lstMVOChanged.Add(mvoObject)
@@ -435,7 +435,7 @@ Public Class frmMusterMapView
                 Next
             ElseIf sList = "reader_locations" Then
                 For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
-                    If mvoObject.record_type = 3 AndAlso Not mvoObject.fixed_location Then
+                    If mvoObject.record_type = MapViewObjectData.RecordType.MusterReader AndAlso Not mvoObject.fixed_location Then
                         For Each reader_locationID In lstInserted.Concat(lstupdated)
                             Dim readerlocData As ReaderLocationData = m_sharedAPI.htReaderLocations.Item(reader_locationID)
                             If Not IsNothing(readerlocData) Then
@@ -456,9 +456,9 @@ Public Class frmMusterMapView
                 ' Recache the muster object data so that it is as up to date as possible
                 For Each mvoObject As MapViewObjectData In m_htSelectedMapViewObjects.Values
                     If Not IsNothing(mvoObject) Then
-                        If mvoObject.record_type = 1 OrElse mvoObject.record_type = 3 Then
+                        If mvoObject.record_type = MapViewObjectData.RecordType.Door OrElse mvoObject.record_type = MapViewObjectData.RecordType.MusterReader Then
                             mvoObject.RecordData = m_sharedAPI.GetCachedReader(mvoObject.record_id)
-                        ElseIf mvoObject.record_type = 0 Then
+                        ElseIf mvoObject.record_type = MapViewObjectData.RecordType.Zone Then
                             mvoObject.RecordData = m_sharedAPI.GetCachedZone(mvoObject.record_id)
                         End If
                     End If

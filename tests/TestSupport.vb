@@ -18,7 +18,7 @@ Module TestSupport
         If File.Exists(db.DatabaseFile) Then File.Delete(db.DatabaseFile)
         Dim sync As New cDatabaseSync("1.0.0.0", db, New cClientSettings, False)
         Dim sMsg As String = ""
-        Assert.True(sync.Initialize(sMsg, DB_TYPES.eSQLite), sMsg)
+        Assert.True(sync.Initialize(sMsg, DB_TYPES.SQLite), sMsg)
         If bDemoData Then CopySeed(sync.GetDatabase(sMsg))
         Return sync
     End Function

@@ -39,15 +39,10 @@ Namespace Ralvaria.Models
 
         Public Enum RecordType
             Zone = 0
-            rtZone = 0
             Door = 1
-            Duress = 1
-            rtUser = 2
-            Reader = 3
+            User = 2
             MusterReader = 3
-            Bluetooth = 3
             Summary = 99
-            rtWaypoint = 99
         End Enum
 
         Public Property map_view_id As Integer

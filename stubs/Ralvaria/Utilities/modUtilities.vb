@@ -1,12 +1,9 @@
 ' Stand-in for the maker's utilities library (Ralvaria.Utilities): enums, null helpers and the database setup dialog.
 Namespace Ralvaria.Utilities
 
-    ''' <summary>VB names ignore case, so SQLite and SQLITE are one member.</summary>
     Public Enum DB_TYPES
         SQLite = 1
-        eSQLite = 1
         SQLServer = 2
-        MSSQL = 2
     End Enum
 
     Public Enum LOG_LEVEL
