@@ -38,9 +38,8 @@ Public Class XPEAPIAndDatabaseInterface
     Private Sub LoadLookupLists()
 
         Dim sErr As String = ""
-        Dim lstMapViews = GetRecordList(Of MapViewData)(sErr)
         lstMapViewData = New List(Of MapViewData)
-        For Each md In lstMapViews
+        For Each md In GetRecordList(Of MapViewData)(sErr)
             lstMapViewData.Add(md)
         Next
 
@@ -166,8 +165,7 @@ Public Class XPEAPIAndDatabaseInterface
             If (dt IsNot Nothing) Then
                 lst = New List(Of MusterActivityData)()
                 For Each dr As DataRow In dt.Rows
-                    Dim Activity As New MusterActivityData(dr)
-                    lst.Add(Activity)
+                    lst.Add(New MusterActivityData(dr))
                 Next
             End If
         Else
@@ -363,11 +361,11 @@ Public Class XPEAPIAndDatabaseInterface
                 htAllZones(i) = GetRecordFromDB(Of ZoneData)(i)
             ElseIf (sList = "reader_locations") Then
                 ' reader
-                Dim rl = CType(GetRecordFromDB(Of ReaderLocationData)(i), ReaderLocationData)
+                Dim rl = GetRecordFromDB(Of ReaderLocationData)(i)
                 If (rl IsNot Nothing) Then htReaderLocations(rl.reader_id) = rl
             ElseIf (sList = "users_last_zone") Then
                 ' user_zone
-                Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)"), UserLastZoneData)
+                Dim ulz = GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)")
                 UpdateUserZone(ulz)
             ElseIf (sList = "map_views") Then
                 Dim mv = GetRecordFromDB(Of MapViewData)(i)
@@ -396,11 +394,11 @@ Public Class XPEAPIAndDatabaseInterface
                 htAllZones(i) = GetRecordFromDB(Of ZoneData)(i)
             ElseIf (sList = "reader_locations") Then
                 ' reader
-                Dim rl = CType(GetRecordFromDB(Of ReaderLocationData)(i), ReaderLocationData)
+                Dim rl = GetRecordFromDB(Of ReaderLocationData)(i)
                 If (rl IsNot Nothing) Then htReaderLocations(rl.reader_id) = rl
             ElseIf (sList = "users_last_zone") Then
                 ' user_zone
-                Dim ulz = CType(GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)"), UserLastZoneData)
+                Dim ulz = GetRecordFromDB(Of UserLastZoneData)(i, "users_last_zone INNER JOIN users USING (id)")
                 UpdateUserZone(ulz)
             ElseIf (sList = "map_views") Then
                 Dim bGotit As Boolean = False
@@ -432,7 +430,7 @@ Public Class XPEAPIAndDatabaseInterface
                 End If
             ElseIf (sList = "reader_locations") Then
                 ' reader
-                Dim rl = CType(GetRecordFromDB(Of ReaderLocationData)(i), ReaderLocationData)
+                Dim rl = GetRecordFromDB(Of ReaderLocationData)(i)
                 If (rl IsNot Nothing) Then
                     If htReaderLocations.ContainsKey(rl.reader_id) Then
                         htReaderLocations.Remove(rl.reader_id)

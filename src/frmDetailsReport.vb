@@ -279,7 +279,7 @@ Public Class frmDetailsReport
                         ' Check to see if there have been any changes to users last zone
                         For Each userId In lstupdated.Concat(lstInserted)
 
-                            Dim lastZone = CType(m_sharedAPI.GetRecordFromDB(Of UserLastZoneData)(userId, ""), UserLastZoneData)
+                            Dim lastZone = m_sharedAPI.GetRecordFromDB(Of UserLastZoneData)(userId, "")
 
                             If lastZone IsNot Nothing AndAlso lastZone.current_zone_id = m_RecordID Then
                                 bRefresh = True

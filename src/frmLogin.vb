@@ -105,7 +105,6 @@ Public Class frmLogin
 
 
             m_RalvariaSync = New cDatabaseSync(g_sApplicationVersion, db, settings, False)
-            Dim connectionType = db.ConnectionType
             m_RalvariaSync.Initialize(sMsg, DB_TYPES.SQLite)
             m_db = m_RalvariaSync.GetDatabase(sMsg)
             m_settings = m_RalvariaSync.GetSettings(sMsg)
@@ -176,16 +175,16 @@ Public Class frmLogin
         ' Certificates are checked by ValidateServerCertificate, which accepts only those with no policy
         ' errors.
         ClientOptions.RemoteCertificateValidationCallback = AddressOf ValidateServerCertificate
-        Using Client As New RestClient(ClientOptions, Nothing, Nothing, False)
+        Using Client As New RestClient(ClientOptions)
 
             ' No serializer options, so property names keep their case, e.g.
             ' {"username":"jdoe","password":"pw"}.
-            Dim JsonContent As String = JsonSerializer.Serialize(New LoginInfo(sUsername, sPassword), CType(Nothing, JsonSerializerOptions))
+            Dim JsonContent As String = JsonSerializer.Serialize(New LoginInfo(sUsername, sPassword))
             Dim request As New RestRequest("login_check", Method.Post)
             request.AddBody(JsonContent, ContentType.Binary)
 
 
-            Dim response As RestResponse = Await Client.ExecuteAsync(request, Nothing)
+            Dim response As RestResponse = Await Client.ExecuteAsync(request)
 
 
             ' Any non-success HTTP status, or a body that is not JSON with a login_id, falls through to

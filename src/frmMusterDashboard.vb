@@ -348,10 +348,6 @@ Public Class frmMusterDashboard
         ' view is already open.
         Dim frm As New frmMusterMapDataView(sharedAPI, mapView)
         Dim bAlreadyLoaded = False
-        Dim firstGrid As frmMusterMapDataView = Nothing
-        If g_lstDataViewForms.Count > 0 Then
-            firstGrid = g_lstDataViewForms(0)
-        End If
 
         'Check to see if the client is already displayed.  If so, let's use that one
         For Each grid In g_lstDataViewForms
@@ -361,11 +357,7 @@ Public Class frmMusterDashboard
             End If
         Next
         If Not bAlreadyLoaded Then
-            If firstGrid IsNot Nothing Then
-                frm.Show(dockMain, WeifenLuo.WinFormsUI.Docking.DockState.Document)
-            Else
-                frm.Show(dockMain, WeifenLuo.WinFormsUI.Docking.DockState.Document)
-            End If
+            frm.Show(dockMain, WeifenLuo.WinFormsUI.Docking.DockState.Document)
             AddDataViewForm(frm)
         End If
 
@@ -635,11 +627,9 @@ Public Class frmMusterDashboard
     ''' call. LoadForms reads it back with the same encoding.
     ''' </summary>
     Public Sub SavePanelLocationsToMySettings()
-        Dim persistString As New StringBuilder()
         Dim sMyLocs As String = ""
         Using memory = New MemoryStream()
             'Save the user's layout configuration
-            Dim Encoding As New UTF8Encoding
             Me.dockMain.SaveAsXml(memory, Encoding.UTF8)
             ' SaveAsXml leaves the stream at its end; without rewinding, ReadToEnd would return an
             ' empty string.
@@ -941,8 +931,7 @@ Public Class frmMusterDashboard
         If sharedAPI.bUseAPI Then
             sharedAPI.API.FinishMuster(iSiteID, -1, Nothing, Nothing, False, sResult)
         Else
-            Dim objDbRequest As cBaseRequest = Nothing
-            objDbRequest = New cFinishMusterRequest(iSiteID, -1)
+            Dim objDbRequest As cBaseRequest = New cFinishMusterRequest(iSiteID, -1)
             m_RalvariaSync.EnqueueRequest(m_db, objDbRequest, Nothing, Nothing, sResult, cDb.UtcNowForDBInsert)
         End If
 
@@ -985,7 +974,7 @@ Public Class frmMusterDashboard
     ''' </summary>
     Private Sub tmrFlashOnActiveMuster_Tick(sender As Object, e As EventArgs) Handles tmrFlashOnActiveMuster.Tick
         For Each grid In g_lstMapsViewForms
-            If CBool(grid.HazardCondition) Then
+            If grid.HazardCondition Then
                 grid.ToggleHazardConditionDisplay()
             Else
                 grid.ClearHazardCondition()
@@ -993,7 +982,7 @@ Public Class frmMusterDashboard
         Next
 
         For Each grid In g_lstDataViewForms
-            If CBool(grid.HazardCondition) Then
+            If grid.HazardCondition Then
                 grid.ToggleHazardConditionDisplay()
             Else
                 grid.ClearHazardCondition()

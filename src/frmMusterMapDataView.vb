@@ -38,7 +38,7 @@ Public Class frmMusterMapDataView
         ' the same map view. The layout loader has to split off that last part.
         Return MyBase.GetPersistString() & "," & GetMapViewID().ToString()
     End Function
-    ReadOnly Property HazardCondition
+    ReadOnly Property HazardCondition As Boolean
         Get
             Return m_bHazard
         End Get
@@ -386,9 +386,7 @@ Public Class frmMusterMapDataView
         ' The start time is fixed once per muster, and later activities never move it. It is
         ' cleared only by StopMusterTimer, when the activity list comes back empty.
         If Not m_musterStartTime.HasValue Then
-            Dim earliest As New Date
-
-            earliest = activities.First.timestamp
+            Dim earliest As Date = activities.First.timestamp
             For Each act In activities
                 If act.timestamp < earliest Then earliest = act.timestamp
             Next
@@ -643,7 +641,6 @@ Public Class frmMusterMapDataView
         Dim item = sender.SelectedObject
         If item Is Nothing Then Return
         If TypeOf (item) Is MapViewSummaryData Then
-            If item Is Nothing OrElse item Is Nothing Then Return
             RaiseEvent ShowRecordDetails(MapViewObjectData.RecordType.Summary, item.id, m_mapView)
         ElseIf TypeOf (item) Is MusterReaderDisplayObject Then
             If item IsNot Nothing AndAlso item.reader IsNot Nothing Then

@@ -87,7 +87,7 @@ Public Class frmMusterMapView
     ''' Set only by RunMusterTimer. Flashing the display is separate and done through
     ''' ToggleHazardConditionDisplay.
     ''' </summary>
-    Public ReadOnly Property HazardCondition
+    Public ReadOnly Property HazardCondition As Boolean
         Get
             Return m_bHazard
         End Get
@@ -184,8 +184,7 @@ Public Class frmMusterMapView
     Private Function ByteArrayToImage(byteArrayIn As Byte()) As Image
         ' GDI+ reads the image from its stream while it is drawn, so the stream stays open with it.
         Dim ms = New IO.MemoryStream(byteArrayIn)
-        Dim returnImage As Image = Image.FromStream(ms)
-        Return returnImage
+        Return Image.FromStream(ms)
     End Function
 
     Private Sub LoadMapPicture(md As MapData, lstMapViewObjects As List(Of MapViewObjectData))
@@ -256,7 +255,7 @@ Public Class frmMusterMapView
                     If mvo.record_type = MapViewObjectData.RecordType.Zone Then
                         Dim zd As ZoneData = mvo.RecordData
                         If Not IsNothing(zd) Then
-                            iNumOccupants = (m_sharedAPI.GetZoneOccupancyCount(zd.id))
+                            iNumOccupants = m_sharedAPI.GetZoneOccupancyCount(zd.id)
                         End If
 
                         ' Create a Zone rect
