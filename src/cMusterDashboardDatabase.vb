@@ -53,8 +53,8 @@ Public Class cMusterDashboardDatabase
     Public Shared Function GetAndCreateMusterDashboardPath(Optional allUsers As Boolean = True) As String
         Dim sFolder As String = ""
         Dim sAppName As String = My.Application.Info.AssemblyName
-        sFolder = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Ralvaria\" & sAppName & "\".Replace("\\", "\")
-        If Not Directory.Exists((sFolder)) Then
+        sFolder = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Ralvaria\" & sAppName & "\"
+        If Not Directory.Exists(sFolder) Then
 
             Dim sid As SecurityIdentifier = New SecurityIdentifier(WellKnownSidType.BuiltinUsersSid, Nothing)
 

@@ -96,22 +96,22 @@ Public Class frmMusterMapDataView
         ' The wheel zooms only while Control is held. The bound is checked before the 2-point
         ' step, so sizes run from 8.25 up to 18.25 (16.25 < 17 still allows one more step).
         If System.Windows.Forms.Control.ModifierKeys = Keys.Control Then ' ZOOM!
-            Dim iIncrement As Single = 2
+            Dim fIncrement As Single = 2
 
             ' Get the current font size
-            Dim iCurrentSize = Font.Size
-            Dim iCurrentMin = 8.25
-            Dim iCurrentMax = 17
+            Dim fCurrentSize = Font.Size
+            Dim fMinSize = 8.25
+            Dim fMaxSize = 17
 
             If e.Delta > 0 Then
                 ' You can specify the increment size here.
-                If iCurrentSize < iCurrentMax Then
+                If fCurrentSize < fMaxSize Then
                     ' Set the new font size 
-                    Me.Font = New System.Drawing.Font(Font.FontFamily.ToString(), iCurrentSize + iIncrement, Font.Style)
+                    Me.Font = New System.Drawing.Font(Font.FontFamily.ToString(), fCurrentSize + fIncrement, Font.Style)
                 End If
             Else
-                If iCurrentSize > iCurrentMin Then
-                    Me.Font = New System.Drawing.Font(Font.FontFamily.ToString(), iCurrentSize - iIncrement, Font.Style)
+                If fCurrentSize > fMinSize Then
+                    Me.Font = New System.Drawing.Font(Font.FontFamily.ToString(), fCurrentSize - fIncrement, Font.Style)
                 End If
             End If
         End If
