@@ -70,7 +70,6 @@ Namespace Ralvaria.DatabaseSyncClient
         Protected m_AllTables As New cSyncTables
         Protected m_db As cDb = Nothing
         Private ReadOnly m_sFile As String
-        Private m_eType As DB_TYPES = DB_TYPES.SQLite
 
         Public Sub New(sFolder As String)
             Dim sDir = If(sFolder, "")
@@ -82,13 +81,6 @@ Namespace Ralvaria.DatabaseSyncClient
         Public ReadOnly Property DatabaseFile As String
             Get
                 Return m_sFile
-            End Get
-        End Property
-
-        ''' <summary>The database type asked for at Initialize (SQLite until then).</summary>
-        Public ReadOnly Property ConnectionType As DB_TYPES
-            Get
-                Return m_eType
             End Get
         End Property
 
@@ -124,7 +116,6 @@ Namespace Ralvaria.DatabaseSyncClient
                 sMsg = "Database type " & eType.ToString() & " is not supported by this program."
                 Return False
             End If
-            m_eType = eType
             If eType <> DB_TYPES.SQLite Then
                 sMsg = "SQL Server is not available on this machine; only SQLite databases can be opened."
                 Return False
