@@ -362,6 +362,7 @@ Public Class frmMusterDashboard
         End If
 
         frm.Activate()
+        SavePanelLocationsToMySettings()
     End Sub
     Private Sub AddMapsViewForm(frm As frmMusterMapView)
         g_lstMapsViewForms.Add(frm)
@@ -917,6 +918,7 @@ Public Class frmMusterDashboard
             Dim frm As New frmDetailsReport(args, m_db, sharedAPI)
             frm.Show(dockMain, WeifenLuo.WinFormsUI.Docking.DockState.Document)
             AddDetailsReportForm(frm)
+            SavePanelLocationsToMySettings()
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
