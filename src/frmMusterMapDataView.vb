@@ -45,16 +45,13 @@ Public Class frmMusterMapDataView
     End Property
     Public Sub ClearHazardCondition()
 
-        ' TabText can be Nothing, and Replace on Nothing would throw, so it falls back to the
-        ' window text first.
-        If Me.TabText Is Nothing Then Me.TabText = Me.Text
+        ' The tab is given the map view's current name, which also removes every marker, so it
+        ' follows a rename and is right for a pane that has not loaded yet.
+        Me.TabText = m_mapView.name
 
         m_bHazard = False
         m_bShowingHazard = False
 
-        ' Replace removes every marker, so a clear after any number of toggles leaves no icon
-        ' behind.
-        Me.TabText = Me.TabText.Replace("⛔", "")
         Me.BackColor = SystemColors.Control
         SplitContainer1.BackColor = SystemColors.Control
         lblStopWatch.ForeColor = Color.Red
@@ -62,7 +59,7 @@ Public Class frmMusterMapDataView
     End Sub
 
     Public Sub ToggleHazardConditionDisplay()
-        If Me.TabText Is Nothing Then Me.TabText = Me.Text
+        Me.TabText = m_mapView.name
 
         If m_bShowingHazard Then
             Me.TabText = "⛔" & Me.TabText
@@ -70,7 +67,6 @@ Public Class frmMusterMapDataView
             SplitContainer1.BackColor = Color.Firebrick
             lblStopWatch.ForeColor = Color.White
         Else
-            Me.TabText = Me.TabText.Replace("⛔", "")
             Me.BackColor = SystemColors.Control
             SplitContainer1.BackColor = SystemColors.Control
             lblStopWatch.ForeColor = Color.Red

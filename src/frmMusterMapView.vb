@@ -98,15 +98,11 @@ Public Class frmMusterMapView
     ''' in.
     ''' </summary>
     Public Sub ClearHazardCondition()
-        ' TabText can still be Nothing before the tab has been given one; fall back to the caption
-        ' so the Replace calls below have a string to work on.
-        If IsNothing(TabText) Then
-            TabText = Me.Text
-        End If
+        ' The tab is given the map view's current name on every call, so it follows a rename and
+        ' is right for a pane that has not loaded yet; this also strips every mark.
+        TabText = m_mapView.name
         m_bHazard = False
         m_bShowingHazard = False
-        ' Replace strips every mark, so stray prefixes from repeated toggles are removed too.
-        TabText = TabText.Replace("⛔", "")
         pnlMap.BackColor = SystemColors.Window
     End Sub
 
@@ -114,9 +110,7 @@ Public Class frmMusterMapView
     Private m_bShowingHazard As Boolean = False
     Public Sub ToggleHazardConditionDisplay()
 
-        If IsNothing(TabText) Then
-            TabText = Me.Text
-        End If
+        TabText = m_mapView.name
 
         ' The flag says what to show on this call and is then flipped, so calling this repeatedly
         ' makes the tab mark and red background flash. It does not check m_bHazard; the caller
@@ -125,7 +119,6 @@ Public Class frmMusterMapView
             TabText = "⛔" & TabText
             pnlMap.BackColor = Color.Firebrick
         Else
-            TabText = TabText.Replace("⛔", "")
             pnlMap.BackColor = SystemColors.Window
         End If
 

@@ -75,6 +75,12 @@ Public Class LiveUpdateTests
         m_db.ExecuteNonQuery("UPDATE map_views SET name='Building B East' WHERE id=2")
         FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 3, Ids(), Ids(2), Ids()))
         Assert.Equal({"Main Site", "Building B East", "Yard"}, MenuTexts())
+        ' The open view's tab follows a rename once the flash timer has run over it.
+        Dim mv = m_dash.g_lstMapsViewForms(0)
+        Assert.True(Pump(Function() mv.TabText IsNot Nothing))
+        m_db.ExecuteNonQuery("UPDATE map_views SET name='Main Campus' WHERE id=1")
+        FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 3, Ids(), Ids(1), Ids()))
+        Assert.True(Pump(Function() mv.DockHandler.TabText = "Main Campus"))
         m_db.ExecuteNonQuery("DELETE FROM map_views WHERE id=1")
         FromSyncThread(Sub() m_dash.ListUpdatedHandler("map_views", 2, Ids(), Ids(), Ids(1)))
         Pump()
