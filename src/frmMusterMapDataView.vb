@@ -80,8 +80,10 @@ Public Class frmMusterMapDataView
 
     Private Sub frmMusterMapDataView_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Details load before the timer starts, so the finish panel's visibility is set before the
-        ' button is enabled or disabled.
+        ' button is enabled or disabled. A muster seen before the pane had a handle was timed on
+        ' the sync thread, whose timer never ticks, so it is stopped and started again here.
         LoadAllDetails()
+        StopMusterTimer()
         RunMusterTimer()
         Me.Text = m_mapView.name
         m_bLoading = False

@@ -130,6 +130,24 @@ Public Class LiveUpdateTests
     End Sub
 
     <Fact>
+    Public Sub ADataViewRestoredBehindTheMapTimesAMusterStartedBeforeItIsOpened()
+        ShowDataView(m_dash, m_dash.g_lstMapsViewForms(0))
+        m_dash.g_lstMapsViewForms(0).Activate()
+        m_dash.SavePanelLocationsToMySettings()
+        m_dash.Close()
+        Dim dash = OpenDashboard(m_sync, 1, True)
+        Dim dv = dash.g_lstDataViewForms(0)
+        m_db.ExecuteNonQuery("INSERT INTO muster_activities (id, muster_site_id, reader_id, user_id, zone_start_id, zone_end_id, timestamp) VALUES (1, 1, 1, 3, 2, 5, '" &
+                             Date.UtcNow.AddMinutes(-2).ToString("yyyy-MM-dd HH:mm:ss") & "')")
+        FromSyncThread(Sub() dash.ListUpdatedHandler("muster_activities", 1, Ids(1), Ids(), Ids()))
+        Assert.True(Pump(Function() dv.TabText IsNot Nothing))
+        Assert.Equal("Main Site", dv.DockHandler.TabText.Replace("⛔", ""))
+        dv.Activate()
+        Assert.True(Pump(Function() dv.Controls.Find("lblStopWatch", True)(0).Text.StartsWith("00:02:")))
+        dash.Close()
+    End Sub
+
+    <Fact>
     Public Sub OpenDetailsReportsRefreshWhenTheirRowsChange()
         Dim mapView = CType(GetField(m_dash.g_lstMapsViewForms(0), "m_mapView"), MapViewData)
         m_dash.ShowDetails(MapViewObjectData.RecordType.Zone, 2, mapView)
