@@ -59,14 +59,13 @@ Public Class frmMusterMapDataView
     End Sub
 
     Public Sub ToggleHazardConditionDisplay()
-        Me.TabText = m_mapView.name
-
         If m_bShowingHazard Then
-            Me.TabText = "⛔" & Me.TabText
+            Me.TabText = "⛔" & m_mapView.name
             Me.BackColor = Color.Firebrick
             SplitContainer1.BackColor = Color.Firebrick
             lblStopWatch.ForeColor = Color.White
         Else
+            Me.TabText = m_mapView.name
             Me.BackColor = SystemColors.Control
             SplitContainer1.BackColor = SystemColors.Control
             lblStopWatch.ForeColor = Color.Red

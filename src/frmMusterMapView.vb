@@ -110,15 +110,14 @@ Public Class frmMusterMapView
     Private m_bShowingHazard As Boolean = False
     Public Sub ToggleHazardConditionDisplay()
 
-        TabText = m_mapView.name
-
         ' The flag says what to show on this call and is then flipped, so calling this repeatedly
         ' makes the tab mark and red background flash. It does not check m_bHazard; the caller
         ' decides when to flash.
         If m_bShowingHazard Then
-            TabText = "⛔" & TabText
+            TabText = "⛔" & m_mapView.name
             pnlMap.BackColor = Color.Firebrick
         Else
+            TabText = m_mapView.name
             pnlMap.BackColor = SystemColors.Window
         End If
 
