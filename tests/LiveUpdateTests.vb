@@ -38,6 +38,12 @@ Public Class LiveUpdateTests
         Pump()
     End Sub
 
+    ''' <summary>Activity 1: user 3 scanned at muster reader 1 of site 1, two minutes ago (UTC).</summary>
+    Private Sub AddMusterScanTwoMinutesAgo()
+        m_db.ExecuteNonQuery("INSERT INTO muster_activities (id, muster_site_id, reader_id, user_id, zone_start_id, zone_end_id, timestamp) VALUES (1, 1, 1, 3, 2, 5, '" &
+                             Date.UtcNow.AddMinutes(-2).ToString("yyyy-MM-dd HH:mm:ss") & "')")
+    End Sub
+
     Private Function MenuTexts() As String()
         Return MenuItem(m_dash, "MapViewToolStripMenuItem").DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray()
     End Function
@@ -95,8 +101,7 @@ Public Class LiveUpdateTests
         Dim btnFinish = CType(dv.Controls.Find("btnFinishMuster", True)(0), Button)
         Assert.False(btnFinish.Enabled)
         ' A scan at a muster reader, with the user's move into the muster area.
-        m_db.ExecuteNonQuery("INSERT INTO muster_activities (id, muster_site_id, reader_id, user_id, zone_start_id, zone_end_id, timestamp) VALUES (1, 1, 1, 3, 2, 5, '" &
-                             Date.UtcNow.AddMinutes(-2).ToString("yyyy-MM-dd HH:mm:ss") & "')")
+        AddMusterScanTwoMinutesAgo()
         m_db.ExecuteNonQuery("UPDATE users_last_zone SET zone_id=5 WHERE id=3")
         FromSyncThread(Sub() m_dash.ListUpdatedHandler("muster_activities", 1, Ids(1), Ids(), Ids()))
         FromSyncThread(Sub() m_dash.ListUpdatedHandler("users_last_zone", 8, Ids(), Ids(3), Ids()))
@@ -137,8 +142,7 @@ Public Class LiveUpdateTests
         m_dash.Close()
         Dim dash = OpenDashboard(m_sync, 1, True)
         Dim dv = dash.g_lstDataViewForms(0)
-        m_db.ExecuteNonQuery("INSERT INTO muster_activities (id, muster_site_id, reader_id, user_id, zone_start_id, zone_end_id, timestamp) VALUES (1, 1, 1, 3, 2, 5, '" &
-                             Date.UtcNow.AddMinutes(-2).ToString("yyyy-MM-dd HH:mm:ss") & "')")
+        AddMusterScanTwoMinutesAgo()
         FromSyncThread(Sub() dash.ListUpdatedHandler("muster_activities", 1, Ids(1), Ids(), Ids()))
         Assert.True(Pump(Function() dv.TabText IsNot Nothing))
         Assert.Equal("Main Site", dv.DockHandler.TabText.Replace("⛔", ""))
